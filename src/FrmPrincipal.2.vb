@@ -1,0 +1,1091 @@
+Imports System.IO.Directory
+Imports Microsoft.VisualBasic.FileIO.FileSystem
+
+
+Partial Public Class FrmPrincipal
+    Inherits System.Windows.Forms.Form
+
+
+    ''' <summary>
+    ''' This handler works as a page-by-page state machine. Each load does one step (fill, click or
+    ''' postback) and returns, and the next DocumentCompleted carries on. Flags such as bPostBack,
+    ''' bEditaAdicao, bApagaAdicao and nPostBackPage carry the step between loads.
+    ''' </summary>
+    Private Sub WBrowser_DocumentCompleted(ByVal sender As Object, ByVal e As System.Windows.Forms.WebBrowserDocumentCompletedEventArgs)
+        Dim bTem As Boolean
+        Dim KeyOrig As String
+
+        ' lblStatus holds the lowercased URL, and the state branches below match against it. Any
+        ' literal URL or PagInicial compared without ToUpper must therefore be lowercase.
+        lblStatus.Text = LCase(e.Url.ToString)
+        ProgressBar1.Value = 0
+
+        If cmdIniciar.Enabled = False Or bEnviaSiscomex = True Then
+            If Grid1.CurrentRow.Index = -1 Then
+                MsgBox("Selecione um Registro para Enviar.", MsgBoxStyle.Information)
+                GoTo fim
+            End If
+
+            Try
+                If bEnviaSiscomex = True Then
+
+                    ' The logged-in user is compared only once a user has been remembered. Right
+                    ' after login the names are filled from the initial Siscomex page instead.
+                    If cNomeUsuario <> "" And cDocumentoUsuario <> "" Then
+                        If Not IsNothing(WBrowser.Document.GetElementById("id-sistema")) Then
+                            If WBrowser.Document.GetElementById("id-sistema").Children.Count > 1 Then
+                                Try
+                                    'VERIFICA SE O USUARIO LOGADO É O MESMO QUE ESTÁ REALIZANDO OS PROCESSSO, CASO CONTRARIO SOLICITARA NOVO LOGIN.
+                                    If Not BrowserVer < 11 Then
+                                        VerificaUsuario(WBrowser.Document.GetElementById("id-sistema").Children(0).OuterText)
+                                    Else
+                                        VerificaUsuario(WBrowser.Document.GetElementById("id-sistema").Children(1).OuterText)
+                                    End If
+
+                                Catch ex As Exception
+                                    MsgBox("Erro buscando usuário", MsgBoxStyle.Critical)
+                                End Try
+                            End If
+                        End If
+
+
+                    End If
+
+                    ' The path is lowercased, so every case label here must be lowercase.
+                    Select Case LCase(e.Url.AbsolutePath.ToString)
+                        Case "/siscomeximpweb-7/login_cert.jsp"
+                            'VERIFICA SE O USUARIO ESTA LOGADO OU NECESSITA DE SENHA
+                            If IsNothing(WBrowser.Document.GetElementById("cpfsenha")) Then
+                                cNomeUsuario = ""
+                                cDocumentoUsuario = ""
+                                Exit Sub
+
+                            End If
+
+                            'VOLTAR PARA PAGINA INICIAL
+
+                            Dim intQtdeLink As Integer
+                            Dim i As Integer
+                            intQtdeLink = WBrowser.Document.Links.Count
+                            For i = 0 To intQtdeLink - 1
+                                If InStr(WBrowser.Document.Links(i).OuterHtml, "/siscomexImpweb-7/inicio.html") > 0 Then
+                                    WBrowser.Document.Links(i).InvokeMember("click")
+                                    Exit For
+                                End If
+
+                            Next
+
+                        Case "/siscomeximpweb-7/inicio.html"
+                            bPostBack = False
+                        Case "/siscomeximpweb-7/private_siscomeximpweb_inicio.do"
+                            'VERIFICAR USUARIO LOGADO
+                            If cNomeUsuario = "" And cDocumentoUsuario = "" Then
+                                Dim Usuario() As String
+                                ' The user text must have the form "name - document". Without the
+                                ' separator, Usuario(1) throws, which cancels through the outer
+                                ' Catch.
+                                Usuario = Split(WBrowser.Document.GetElementById("id-sistema").Children(0).Children(0).Children(0).Children(0).OuterText, " - ")
+                                cNomeUsuario = Usuario(0)
+                                cDocumentoUsuario = Usuario(1)
+                            End If
+                            'UTILIZANDO A PAGINA ATUALIZADA
+                            WBrowser.Navigate("https://www1c.siscomex.receita.fazenda.gov.br/importacaoweb-7/DeclararICMSMenu.do?i=0")
+                        Case "/importacaoweb-7/declararicmsmenu.do"
+
+                            'SE NA MEMORIA ESTA O MESMO USUARIO QUE DIGITOU
+                            ' NO SISTEMA ELA IMPORTA AS INFOR. CASO CONTRARIO OBRIGA O USUARIO A FAZER LOGOFF
+                            VerificaDadosInicio()
+
+                            Dim Declaracao As String
+                            Dim UF As String
+                            Dim Banco As String
+                            Dim Agencia As String
+                            Dim Valor As String
+                            Dim Tipo As String
+                            Dim Data As String
+                            Dim strDeclSub As String
+
+                            Declaracao = Grid1("D.I.", iGrid).Value
+                            UF = Grid1("UF", iGrid).Value
+                            Banco = Grid1("BANCO", iGrid).Value
+                            Agencia = Grid1("AGENCIA", iGrid).Value
+                            Valor = Grid1("VAL. RECEITA", iGrid).Value
+                            Tipo = Grid1("Tipo Recolhimento", iGrid).Value
+                            Data = Grid1("DATA PAGTO", iGrid).Value
+                            strDeclSub = Grid1("Decl Substitutiva", iGrid).Value
+
+                            DelayCampo(False)
+                            ' Only "tp" is passed "onchange", and it is filled first. The other
+                            ' fields are written after it.
+                            PreencheWebBrowser(WBrowser, "tp", Tipo, "value", "onchange", True)
+
+                            DelayCampo(False)
+                            PreencheWebBrowser(WBrowser, "numDI", Declaracao, "value", "", True)
+
+                            DelayCampo(False)
+                            ' Only "S" selects the substitute declaration (op2). Any other value,
+                            ' including empty, selects op1.
+                            If strDeclSub = "S" Then
+                                WBrowser.Document.GetElementById("op2").SetAttribute("checked", "True")
+                            Else
+                                WBrowser.Document.GetElementById("op1").SetAttribute("checked", "True")
+                            End If
+
+                            DelayCampo(False)
+                            PreencheWebBrowser(WBrowser, "uf", UF, "value", "", True)
+
+                            DelayCampo(False)
+                            ' Bank, agency, value and date are filled only for Tipo "1". Other
+                            ' types leave them blank.
+                            If Tipo = "1" Then
+                                PreencheWebBrowser(WBrowser, "banco", Banco, "value", "", True)
+                                DelayCampo(False)
+                                PreencheWebBrowser(WBrowser, "agencia", Agencia, "value", "", True)
+                                DelayCampo(False)
+                                PreencheWebBrowser(WBrowser, "valor", Valor, "value", "", True)
+                                DelayCampo(False)
+                                PreencheWebBrowser(WBrowser, "dataDar", Data, "value", "", True)
+                                DelayCampo(False)
+                            End If
+                            ' Set before the click so that Timer1 is already running when
+                            ' registrar is invoked.
+                            cTextoBotao = "OK"
+                            Timer1.Enabled = True
+                            WBrowser.Document.GetElementById("registrar").InvokeMember("click")
+
+                        Case "/importacaoweb-7/declararicms.do"
+                            'Tela com status Recolhimento realizado;
+                            'Grava status no arquivo
+                            If cTextoMsgbox <> "" Then
+                                objCb.DBFSelect("rigare")
+                                objCb.NtxSelect("rigare")
+                                ' Key layout: registro padded to 12, one type letter, then the
+                                ' ICMS rate and the reduction rate, each as 5 characters. Example
+                                ' with two regional decimals: registro "1234", type "GNRE",
+                                ' AliqICM "7", AliqReducao "" gives "1234        G" & " 7.00" & "
+                                ' ".
+                                KeyOrig = registro.PadRight(12, Space(1))
+                                ' Same key layout as after page1, except that "DECLARAÇÃO." (with
+                                ' the period) maps to X here.
+                                Select Case UCase(Grid1(0, iGrid).Value)
+                                    Case "LIBERAÇÃO"
+                                        KeyOrig = KeyOrig + "L"
+                                    Case "GNRE"
+                                        KeyOrig = KeyOrig + "G"
+                                    Case "DECLARAÇÃO"
+                                        KeyOrig = KeyOrig + "D"
+                                    Case "DECLARAÇÃO."
+                                        KeyOrig = KeyOrig + "X"
+                                    Case Else
+                                        KeyOrig = KeyOrig + "R"
+                                End Select
+                                If AliqICM <> "" Then
+                                    ' FormatNumber uses the regional decimal comma, and it is
+                                    ' replaced by a dot to match the stored key. PadLeft never
+                                    ' truncates, so a rate wider than 5 characters lengthens the
+                                    ' key.
+                                    KeyOrig = KeyOrig + Replace(FormatNumber(AliqICM), ",", ".").PadLeft(5)
+                                Else
+                                    KeyOrig = KeyOrig + Space(5)
+                                End If
+                                If AliqReducao <> "" Then
+                                    KeyOrig = KeyOrig + Replace(FormatNumber(AliqReducao), ",", ".").PadLeft(5)
+
+                                Else
+                                    KeyOrig = KeyOrig + Space(5)
+                                End If
+                                objCb.DBFSeek(KeyOrig, "REGISTRO")
+                                ' DBFSeek can stop on a neighbouring record, so the write happens
+                                ' only when the trimmed Registro equals the process. Only Registro
+                                ' is compared, not the type letter or the rates.
+                                If objCb.FieldGet(objCb.DBFAtual, "Registro").Trim = registro Then
+                                    objCb.DBFAtualizar("DECL_TEXTO", cTextoMsgbox)
+                                    ' DECL_SISCO is stored as yyyyMMdd, while EMISSAO after page1
+                                    ' uses dd/MM/yyyy.
+                                    objCb.DBFAtualizar("DECL_SISCO", Format(Now(), "yyyyMMdd"))
+                                End If
+                                objCb.Commitall()
+                                objCb.Finalizar()
+                            End If
+                            MsgBox(cTextoMsgbox, MsgBoxStyle.Information)
+                            GoTo fim
+                        Case Else
+                            ' An unexpected Siscomex page is only reported. The run is not
+                            ' cancelled, so the next load is still handled.
+                            MsgBox(e.Url.AbsolutePath.ToString)
+
+                    End Select
+
+                Else
+
+                    Select Case cSitePadrao
+
+                        Case 0 'SAO PAULO
+                            Select Case LCase(e.Url.AbsolutePath.ToString)
+                                Case "/simp/default.aspx"
+TelaDefault:
+                                    DelayCampo(False)
+
+                                    ' The HTML is searched for "lblErro" before GetElementById
+                                    ' because the element is Nothing when absent. This exact
+                                    ' declaratory-mode text is not treated as an error, and it
+                                    ' lets the guide choice below go ahead.
+                                    If InStr(1, WBrowser.Document.Body.Parent.InnerHtml, "lblErro", vbTextCompare) > 0 Then
+
+                                        If WBrowser.Document.GetElementById("lblErro").InnerHtml = "DOCUMENTO(S) (GARE/GNRE/GUIA) GERADO(S) NO MODO DECLARATÓRIO." Then
+                                            bTem = True
+                                        Else
+                                            MsgBox(WBrowser.Document.GetElementById("lblErro").InnerHtml, MsgBoxStyle.Critical, "Mensagem do site do Sefaz")
+                                            cancela = True
+                                            GoTo fim
+                                        End If
+
+                                    End If
+                                    ' The page is identified by its form action, written with or
+                                    ' without a quote after "action=".
+                                    If bTem = False And (InStr(1, WBrowser.Document.Body.Parent.InnerHtml, "action=inicial.aspx", vbTextCompare) > 0 Or InStr(1, WBrowser.Document.Body.Parent.InnerHtml, "action=" & Chr(34) & "inicial.aspx", vbTextCompare) > 0) Then
+
+                                        EncheTela1_SP()
+                                    ElseIf bTem = True Or InStr(1, WBrowser.Document.Body.Parent.InnerHtml, "action=di.aspx", vbTextCompare) > 0 Or InStr(1, WBrowser.Document.Body.Parent.InnerHtml, "action=" & Chr(34) & "di.aspx", vbTextCompare) > 0 Then
+                                        Select Case UCase(Grid1(0, iGrid).Value)
+
+                                            Case "LIBERAÇÃO"
+                                                'tela de dar liberação
+                                                If InStr(1, WBrowser.Document.Body.Parent.InnerHtml, "btnGuia", vbTextCompare) > 0 Then
+                                                    WBrowser.Document.GetElementById("btnGuia").InvokeMember("click")
+                                                Else
+                                                    MsgBox("Para este processo não está disponível a opção/botão GUIA DE LIBERAÇÃO no site da SEFAZ, o Garenet não pode prosseguir.", MsgBoxStyle.Critical, "Impedimento SEFAZ")
+                                                    cancela = True
+                                                    GoTo fim
+                                                End If
+
+                                            Case "GNRE"
+                                                'funcao para preencher guias GNRE   
+                                                WBrowser.Document.GetElementById("btnGnre").InvokeMember("click")
+                                            Case Else
+
+                                                Dim dtpagamento As String
+                                                ' The INI text is converted to a Date under the
+                                                ' current culture when compared. From that date on,
+                                                ' DARE replaces GARE, and 01/01/2030 applies when
+                                                ' the key is missing. Text that cannot be converted
+                                                ' throws into the outer Catch.
+                                                dtpagamento = LerINI("GARE_SP", "DATA_DARE", "01/01/2030", "")
+                                                If Now.Date >= dtpagamento Then
+                                                    WBrowser.Document.GetElementById("btnDare").InvokeMember("click")
+                                                Else
+                                                    WBrowser.Document.GetElementById("btnGare").InvokeMember("click")
+                                                End If
+
+                                        End Select
+                                    End If
+
+                                Case "/simp/inicial.aspx"
+                                    DelayCampo(False)
+
+                                    If InStr(1, WBrowser.Document.Body.Parent.InnerHtml, "lblErro", vbTextCompare) <> 0 Then
+                                        If WBrowser.Document.GetElementById("lblErro").InnerHtml <> "" Then
+                                            If WBrowser.Document.GetElementById("lblErro").InnerHtml <> "DOCUMENTO(S) (GARE/GNRE/GUIA) GERADO(S) NO MODO DECLARATÓRIO." Then
+                                                MsgBox(WBrowser.Document.GetElementById("lblErro").InnerHtml, MsgBoxStyle.Critical, "Mensagem do site do Sefaz")
+                                                cancela = True
+                                                GoTo fim
+                                            End If
+
+                                        End If
+                                    End If
+
+                                    If InStr(1, WBrowser.Document.Body.Parent.InnerHtml, "action=di.aspx", vbTextCompare) > 0 Or InStr(1, WBrowser.Document.Body.Parent.InnerHtml, "action=" & Chr(34) & "di.aspx", vbTextCompare) > 0 Then
+                                        ' A non-empty TESTE key only adds diagnostic message
+                                        ' boxes.
+                                        If LerINI("CONFIGURACAO", "TESTE", "", "") <> "" Then
+                                            MsgBox(InStr(1, WBrowser.Document.Body.InnerHtml, "dtgAdicao", vbTextCompare))
+                                        End If
+
+                                        ' With additions listed, LIBERAÇÃO first opens the first
+                                        ' addition for editing. bEditaAdicao then routes di.aspx
+                                        ' and alteraadicao.aspx to the edit branch.
+                                        If InStr(1, WBrowser.Document.Body.InnerHtml, "dtgAdicao", vbTextCompare) <> 0 Then
+
+                                            Select Case UCase(Grid1(0, iGrid).Value)
+
+                                                Case "LIBERAÇÃO"
+                                                    If LerINI("CONFIGURACAO", "TESTE", "", "") <> "" Then
+                                                        MsgBox(WBrowser.Document.GetElementById("dtgAdicao").Children(0).Children(1).Children(0).InnerHtml)
+                                                    End If
+
+                                                    Dim strID As String
+                                                    ' Relies on the table layout: the first element in
+                                                    ' the first cell of the second row of the table's
+                                                    ' first child, clicked through its Name.
+                                                    strID = WBrowser.Document.GetElementById("dtgAdicao").Children(0).Children(1).Children(0).Children(0).Name
+                                                    WBrowser.Document.GetElementById(strID).InvokeMember("click")
+                                                    bEditaAdicao = True
+                                                Case "GNRE"
+                                                    'funcao para preencher guias GNRE
+                                                    If InStr(1, WBrowser.Document.Body.InnerHtml, "btnGnre", vbTextCompare) = 0 Then
+                                                        MsgBox("Para este processo não está disponível a opção/botão GNRE no site da SEFAZ, o Garenet não pode prosseguir.", MsgBoxStyle.Critical, "Impedimento SEFAZ")
+                                                    Else
+                                                        WBrowser.Document.GetElementById("btnGnre").InvokeMember("click")
+                                                    End If
+
+                                                Case Else
+                                                    'do resto    - GARE - DARE
+                                                    Dim dtpagamento As String
+                                                    dtpagamento = LerINI("GARE_SP", "DATA_DARE", "01/01/2030", "")
+                                                    If Now.Date >= dtpagamento Then
+                                                        If InStr(1, WBrowser.Document.Body.InnerHtml, "btnDare", vbTextCompare) = 0 Then
+                                                            MsgBox("Para este processo não está disponível a opção/botão DARE no site da SEFAZ, o Garenet não pode prosseguir.", MsgBoxStyle.Critical, "Impedimento SEFAZ")
+                                                        Else
+                                                            WBrowser.Document.GetElementById("btnDare").InvokeMember("click")
+                                                        End If
+
+                                                    Else
+                                                        If InStr(1, WBrowser.Document.Body.InnerHtml, "btnGare", vbTextCompare) = 0 Then
+                                                            MsgBox("Para este processo não está disponível a opção/botão GARE no site da SEFAZ, o Garenet não pode prosseguir.", MsgBoxStyle.Critical, "Impedimento SEFAZ")
+                                                        Else
+                                                            WBrowser.Document.GetElementById("btnGare").InvokeMember("click")
+                                                        End If
+                                                    End If
+
+                                            End Select
+                                        Else
+
+                                            Select Case UCase(Grid1(0, iGrid).Value)
+
+                                                Case "LIBERAÇÃO"
+                                                    WBrowser.Document.GetElementById("btnGuia").InvokeMember("click")
+
+                                                Case "GNRE"
+                                                    'funcao para preencher guias GNRE
+                                                    WBrowser.Document.GetElementById("btnGnre").InvokeMember("click")
+                                                Case Else
+                                                    Dim dtpagamento As String
+                                                    dtpagamento = LerINI("GARE_SP", "DATA_DARE", "01/01/2030", "")
+                                                    If Now.Date >= dtpagamento Then
+                                                        WBrowser.Document.GetElementById("btnDare").InvokeMember("click")
+                                                    Else
+                                                        WBrowser.Document.GetElementById("btnGare").InvokeMember("click")
+                                                    End If
+
+                                            End Select
+
+                                        End If
+
+                                    End If
+
+                                Case "/simp/di.aspx", "/simp/alteraadicao.aspx"
+                                    If bEditaAdicao = True Then
+
+                                        ' An empty lblErro means editing is finished. "No value
+                                        ' changed" moves to the next addition, or back when
+                                        ' btnProxima is absent, and waits for that load.
+                                        If InStr(1, WBrowser.Document.Body.InnerHtml, "lblErro", vbTextCompare) <> 0 Then
+                                            If WBrowser.Document.GetElementById("lblErro").InnerHtml = "" Then
+                                                GoTo SemAlteracao
+                                            ElseIf WBrowser.Document.GetElementById("lblErro").InnerHtml.Trim = "Não houve alteração em nenhum valor!" Then
+                                                If InStr(1, WBrowser.Document.Body.InnerHtml, "btnProxima", vbTextCompare) = 0 Then
+                                                    WBrowser.Document.GetElementById("btnVoltar").InvokeMember("click")
+                                                Else
+                                                    WBrowser.Document.GetElementById("btnProxima").InvokeMember("click")
+                                                End If
+
+                                                Exit Sub
+                                            ElseIf WBrowser.Document.GetElementById("lblErro").InnerHtml.Trim <> "" Then
+
+
+                                                MsgBox(WBrowser.Document.GetElementById("lblErro").InnerHtml, MsgBoxStyle.Critical, "Mensagem do site do Sefaz")
+                                                cancela = True
+                                                GoTo fim
+                                            End If
+
+                                        End If
+
+
+                                        If InStr(1, WBrowser.Document.Body.InnerHtml, "btnAlterar", vbTextCompare) <> 0 Then
+                                            ' Additions of a RECOLHIMENTO process are saved
+                                            ' unchanged.
+                                            If UCase(Grid1(0, iGrid).Value) = "RECOLHIMENTO" Then
+                                                bPostBack = False
+                                                DelayCampo(False)
+                                                WBrowser.Document.GetElementById("btnAlterar").InvokeMember("click")
+                                                Exit Sub
+                                            End If
+
+                                            bIndiceRigar2 = True
+                                            objCb.DBFSelect("rigar2")
+                                            objCb.NtxSelect("rigar2")
+                                            objCb.DBFGotop()
+                                            ' Seek key is the 12-character padded registro plus
+                                            ' the addition number from the page as 3 digits.
+                                            ' Example: "1234" and addition "7" give "1234
+                                            ' 007". A non-numeric lblAdicao makes CInt throw,
+                                            ' which ends in the outer Catch.
+                                            objCb.DBFSeek(registro.PadRight(12, Space(1)) & String.Format("{0:000}", CInt(WBrowser.Document.GetElementById("lblAdicao").InnerText)), "REGISTRO")
+                                            bIndiceRigar2 = False
+
+                                            ' Additions with no rigar2 record, and for LIBERAÇÃO
+                                            ' those whose TIPOGARE is not "L", are saved
+                                            ' unchanged.
+                                            If objCb.DBFEof Then
+                                                bPostBack = False
+                                                DelayCampo(False)
+                                                WBrowser.Document.GetElementById("btnAlterar").InvokeMember("click")
+                                                Exit Sub
+                                            End If
+
+                                            If UCase(Grid1(0, iGrid).Value) = "LIBERAÇÃO" And objCb.FieldGet(objCb.DBFAtual, "TIPOGARE").Trim <> "L" Then
+                                                bPostBack = False
+                                                DelayCampo(False)
+                                                WBrowser.Document.GetElementById("btnAlterar").InvokeMember("click")
+                                                Exit Sub
+                                            End If
+
+                                            ' A differing NCM stops the whole process rather than
+                                            ' sending a wrong classification.
+                                            If Not objCb.DBFEof And objCb.FieldGet(objCb.DBFAtual, "NCM").Trim <> WBrowser.Document.GetElementById("lblCdMercadoria").InnerText Then
+                                                MsgBox("As informações de NCM do site estão diferentes do Siscex." & vbCrLf & "Não será possível continuar", MsgBoxStyle.Critical)
+                                                cancela = True
+                                                GoTo fim
+                                            End If
+
+                                            If objCb.FieldGet(objCb.DBFAtual, "TRAT_TRIB").Trim = "" Then
+                                                MsgBox("Campo Tratamento Tributário não preenchido no Siscex.", MsgBoxStyle.Critical)
+                                                cancela = True
+                                                GoTo fim
+                                            End If
+
+                                            ' The box is ticked through the keyboard, and the sub
+                                            ' then exits. Processing of this addition resumes only
+                                            ' when the page loads again.
+                                            If Not CBool(WBrowser.Document.GetElementById("ckbTributado").GetAttribute("checked")) Then
+                                                WBrowser.Document.GetElementById("ckbTributado").Focus()
+                                                ' SendKeys goes to whichever window has focus, so
+                                                ' the form must stay in front while this runs.
+                                                SendKeys.Send("SPACE BAR")
+                                                DelayCampo(True)
+                                                Exit Sub
+                                            End If
+
+                                            ' When the page dropdown already equals TRAT_TRIB, no
+                                            ' postback is needed, so the fill continues as if the
+                                            ' postback had already happened.
+                                            If bPostBack = False And CInt(WBrowser.Document.GetElementById("ddlTributado").GetAttribute("value")) = CInt(objCb.FieldGet(objCb.DBFAtual, "TRAT_TRIB").Trim) Then bPostBack = True
+
+                                            If bPostBack Then
+                                                ' Only treatment codes above 1 are written and
+                                                ' posted back here. For 0 or 1 the dropdown is left
+                                                ' as the site has it, and the remaining fields are
+                                                ' filled.
+                                                If CInt(WBrowser.Document.GetElementById("ddlTributado").GetAttribute("value")) <> CInt(objCb.FieldGet(objCb.DBFAtual, "TRAT_TRIB").Trim) Then
+                                                    If Not WBrowser.Document.GetElementById("ddlTributado").Enabled Then
+                                                        MsgBox("CAMPO TRATAMENTO TRIBUTÁRIO NO SITE DO SEFAZ ESTA DESABILITADO.", MsgBoxStyle.Critical)
+                                                        cancela = True
+                                                        GoTo fim
+                                                    End If
+                                                    WBrowser.Document.GetElementById("ddlTributado").Focus()
+                                                    If CInt(objCb.FieldGet(objCb.DBFAtual, "TRAT_TRIB").Trim) > 1 Then
+                                                        WBrowser.Document.GetElementById("ddlTributado").SetAttribute("value", CStr(CInt(objCb.FieldGet(objCb.DBFAtual, "TRAT_TRIB").Trim)))
+                                                        ' The postback reloads the page. Exiting with
+                                                        ' bPostBack True makes the next load skip straight
+                                                        ' to filling the other fields.
+                                                        WBrowser.Document.InvokeScript("__doPostBack", New Object() {"\'ddlTributado\'", "\'\'"})
+                                                        bPostBack = True
+                                                        Exit Sub
+                                                    End If
+                                                End If
+
+                                                DelayCampo(False)
+                                                ' The specific basis dropdown is optional on the
+                                                ' page. Its value is read back after it is set,
+                                                ' because a code missing from the list leaves the
+                                                ' dropdown showing a different value.
+                                                If WBrowser.Document.GetElementById("ddlFundEspecifica") <> Nothing Then
+                                                    WBrowser.Document.GetElementById("ddlFundEspecifica").SetAttribute("value", objCb.FieldGet(objCb.DBFAtual, "FUND_ESPEC").Trim)
+                                                    DelayCampo(False)
+                                                    If WBrowser.Document.GetElementById("ddlFundEspecifica").GetAttribute("value") <> objCb.FieldGet(objCb.DBFAtual, "FUND_ESPEC").Trim Then
+                                                        MsgBox("Código de Fundamento Específico: " & objCb.FieldGet(objCb.DBFAtual, "FUND_ESPEC").Trim & " não encontrado no site do SeFaz-SP.", MsgBoxStyle.Critical, "Impedimento SEFAZ")
+                                                        cancela = True
+                                                        GoTo fim
+                                                    End If
+                                                End If
+
+                                                DelayCampo(False)
+                                                ' The site expects a decimal comma. Example:
+                                                ' VALOR_TOT "1234.56" becomes "1234,56".
+                                                WBrowser.Document.GetElementById("txtFob").SetAttribute("value", Replace(objCb.FieldGet(objCb.DBFAtual, "VALOR_TOT").Trim, ".", ","))
+
+                                                Dim strObs As String
+                                                Dim strFundLegal As String
+                                                Dim strDescricao As String
+                                                Dim intDescr As Integer
+
+                                                strObs = ""
+                                                strObs = objCb.FieldGet(objCb.DBFAtual, "OBS1").Trim
+                                                strFundLegal = objCb.FieldGet(objCb.DBFAtual, "FUND_LEGAL").Trim
+
+                                                ' Selecting ridexo moves the current record away
+                                                ' from rigar2, so every rigar2 field needed below
+                                                ' (OBS1, FUND_LEGAL) must be read before this line.
+                                                objCb.DBFSelect("ridexo")
+                                                objCb.NtxSelect("ridexo")
+                                                objCb.DBFGotop()
+                                                objCb.DBFSeek(strFundLegal, "CODIGO")
+                                                If Not objCb.DBFEof Then
+                                                    strDescricao = ""
+                                                    ' Joins DESCR01 to DESCR06, each preceded by a
+                                                    ' space, so the text starts with a space. The OBS1
+                                                    ' text from rigar2 is appended after one more space.
+                                                    For intDescr = 1 To 6
+                                                        strDescricao = strDescricao & " " & objCb.FieldGet(objCb.DBFAtual, "DESCR0" & intDescr).Trim
+                                                    Next
+                                                    DelayCampo(False)
+                                                    WBrowser.Document.GetElementById("txtTributado").SetAttribute("value", strDescricao & " " & strObs)
+                                                End If
+
+                                                WBrowser.Document.GetElementById("btnAlterar").InvokeMember("click")
+                                                ' Reset after saving, so the next addition starts by
+                                                ' checking the dropdown again.
+                                                bPostBack = False
+                                            Else
+                                                If Not WBrowser.Document.GetElementById("ddlTributado").Enabled Then
+                                                    MsgBox("CAMPO TRATAMENTO TRIBUTÁRIO NO SITE DO SEFAZ ESTA DESABILITADO.", MsgBoxStyle.Critical)
+                                                    cancela = True
+                                                    GoTo fim
+                                                End If
+                                                WBrowser.Document.GetElementById("ddlTributado").Focus()
+                                                WBrowser.Document.GetElementById("ddlTributado").SetAttribute("value", CStr(CInt(objCb.FieldGet(objCb.DBFAtual, "TRAT_TRIB").Trim)))
+                                                WBrowser.Document.InvokeScript("__doPostBack", New Object() {"\'ddlTributado\'", "\'\'"})
+                                                bPostBack = True
+                                            End If
+                                        Else
+' Also reached by GoTo when lblErro is empty. Editing ends, and every type other than LIBERAÇÃO,
+' GNRE included, goes to btnGare here.
+SemAlteracao:
+                                            bEditaAdicao = False
+                                            objCb.DBFSelect("rigare")
+                                            objCb.NtxSelect("rigare")
+
+
+                                            Select Case UCase(Grid1(0, iGrid).Value)
+
+                                                Case "LIBERAÇÃO"
+                                                    If InStr(1, WBrowser.Document.Body.InnerHtml, "btnGuia", vbTextCompare) = 0 Then
+                                                        MsgBox("Para este processo não está disponível a opção/botão GUIA DE LIBERAÇÃO no site da SEFAZ, o Garenet não pode prosseguir.", MsgBoxStyle.Critical, "Impedimento SEFAZ")
+                                                    Else
+                                                        WBrowser.Document.GetElementById("btnGuia").InvokeMember("click")
+                                                    End If
+
+                                                Case Else
+                                                    If InStr(1, WBrowser.Document.Body.InnerHtml, "btnGare", vbTextCompare) = 0 Then
+                                                        MsgBox("Para este processo não está disponível a opção/botão GARE no site da SEFAZ, o Garenet não pode prosseguir.", MsgBoxStyle.Critical, "Impedimento SEFAZ")
+                                                    Else
+                                                        WBrowser.Document.GetElementById("btnGare").InvokeMember("click")
+                                                    End If
+                                            End Select
+
+                                            Exit Sub
+                                        End If
+                                    Else
+                                        If InStr(1, WBrowser.Document.Body.Parent.InnerHtml, "lblErro", vbTextCompare) <> 0 Then
+
+                                            MsgBox(WBrowser.Document.GetElementById("lblErro").InnerHtml, MsgBoxStyle.Critical, "Mensagem do site do Sefaz")
+                                            cancela = True
+                                            GoTo fim
+                                        End If
+
+                                        Select Case UCase(Grid1(0, iGrid).Value)
+
+                                            Case "LIBERAÇÃO"
+                                                'tela de dar liberação
+                                                EncheTelaLiberacao_SP()
+
+                                            Case "GNRE"
+                                                'funcao para preencher guias GNRE
+                                                EncheTelaGNRE_SP()
+                                            Case Else
+                                                'do resto    - GARE - DARE
+                                                EncheTelaGare_SP()
+
+
+                                        End Select
+                                    End If
+
+                                ' btnGera is clicked and page1 runs at once, without waiting for a
+                                ' further page load.
+                                Case "/simp/gare.aspx", "/simp/gnre.aspx", "/simp/dare.aspx"
+
+                                    If InStr(1, WBrowser.Document.Body.Parent.InnerHtml, "lblErro", vbTextCompare) <> 0 Then
+
+                                        MsgBox(WBrowser.Document.GetElementById("lblErro").InnerHtml, MsgBoxStyle.Critical, "Mensagem do site do Sefaz")
+                                        cancela = True
+                                        GoTo fim
+                                    End If
+
+                                    DelayCampo(False)
+                                    If IsNothing(WBrowser.Document.GetElementById("btnGera")) = False Then
+                                        WBrowser.Document.GetElementById("btnGera").InvokeMember("click")
+                                        'conferir page1 e gerar pdf
+                                        GoTo page1
+
+                                    Else
+                                        MsgBox("Erro ao carregar a pagina para gerar a Gare", MsgBoxStyle.Critical, "Erro no preenchimento.")
+                                        cancela = True
+
+
+                                        GoTo fim
+                                    End If
+
+                                Case "/simp/guia.aspx", "/simp/guiaadicoes.aspx", "/simp/guiaadicoesaltera.aspx"
+                                    If InStr(1, WBrowser.Document.Body.InnerHtml, "lblErro", vbTextCompare) <> 0 Then
+
+                                        If WBrowser.Document.GetElementById("lblErro").InnerHtml.Trim <> "" Then
+                                            MsgBox(WBrowser.Document.GetElementById("lblErro").InnerHtml, MsgBoxStyle.Critical, "Mensagem do site do Sefaz")
+                                            cancela = True
+                                            GoTo fim
+                                        End If
+                                    End If
+
+                                    ' "guiaimg" means the guide is already generated. It is
+                                    ' recorded only while a transfer is running (Iniciar
+                                    ' disabled).
+                                    If InStr(1, WBrowser.Document.Body.Parent.InnerHtml, "guiaimg", vbTextCompare) <> 0 Then
+                                        If cmdIniciar.Enabled = False Then
+                                            'tela que gera Guia da Liberação
+                                            'pdf gerado
+
+                                            GoTo page1
+                                        Else
+                                            Exit Sub
+                                        End If
+
+                                    End If
+
+
+                                    objCb.DBFSelect("rigar2")
+                                    objCb.NtxSelect("rigar2")
+
+                                    ' First pass on the guide page (bPostBack False): existing
+                                    ' addition rows are removed one per load, by selecting the
+                                    ' first row and then clicking btnApaga on the next load. Only
+                                    ' when dtgAdicao is gone does the walk start at the first
+                                    ' rigar2 record of the process.
+                                    If bPostBack = False Then
+                                        If bApagaAdicao = False Then
+                                            If InStr(1, WBrowser.Document.Body.InnerHtml, "dtgAdicao", vbTextCompare) <> 0 Then
+                                                'Apagar
+                                                Dim strID As String
+                                                strID = WBrowser.Document.GetElementById("dtgAdicao").Children(0).Children(1).Children(0).Children(0).Name
+                                                WBrowser.Document.GetElementById(strID).InvokeMember("click")
+                                                bApagaAdicao = True
+                                                Exit Sub
+                                            End If
+                                        Else
+                                            WBrowser.Document.GetElementById("btnApaga").InvokeMember("click")
+                                            bApagaAdicao = False
+                                            Exit Sub
+                                        End If
+                                        If bPostBackTratTrib = False Then
+
+                                            objCb.DBFGotop()
+                                            objCb.DBFSeek(registro.PadRight(12, Space(1)), "REGISTRO")
+                                            If objCb.DBFEof Then
+                                                MsgBox("Não foi encontrada nenhuma adição para o processo " & registro, MsgBoxStyle.Information)
+                                                cancela = True
+                                                GoTo fim
+                                            End If
+                                        End If
+
+                                    Else
+                                        ' Later passes move to the next rigar2 record, unless
+                                        ' bPostBackTratTrib asks to stay on the current one.
+                                        If bPostBackTratTrib = False Then
+                                            objCb.DBFSkip()
+                                        End If
+                                    End If
+
+                                    While objCb.DBFEof = False
+
+                                        ' A record is used only when TIPOGARE equals the first
+                                        ' letter of the grid type, e.g. "LIBERAÇÃO" matches "L".
+                                        ' An empty grid type makes Substring throw.
+                                        If Grid1(0, iGrid).Value.ToString.Substring(0, 1).ToUpper = objCb.FieldGet(objCb.DBFAtual, "TIPOGARE").Trim.ToUpper Then
+
+                                            ' The index is ordered by REGISTRO, so the first
+                                            ' record of another process means this one has no more
+                                            ' additions, and the guide is generated.
+                                            If UCase(registro) = UCase(objCb.FieldGet(objCb.DBFAtual, "REGISTRO").Trim) Then
+                                                If objCb.FieldGet(objCb.DBFAtual, "TRAT_TRIB").Trim = "" Then
+                                                    MsgBox("Campo Tratamento Tributário não preenchido no Siscex. " & "Adição: " & objCb.FieldGet(objCb.DBFAtual, "ADICAO").Trim, MsgBoxStyle.Critical)
+                                                    cancela = True
+                                                    GoTo fim
+
+                                                Else
+                                                    'rotinas de preenchimento
+                                                    EncheAdicoes_SP()
+
+                                                End If
+                                                ' One addition is filled per page load. The loop
+                                                ' stops here and the next load resumes from the
+                                                ' current record.
+                                                Exit While
+
+                                            Else
+                                                bPostBack = False
+                                                WBrowser.Document.GetElementById("btnGera").InvokeMember("click")
+                                                'conferir page1 e gerar pdf
+                                                GoTo page1
+                                            End If
+
+                                        Else
+                                            objCb.DBFSkip()
+
+                                        End If
+                                    End While
+
+                                    ' Reaching end of file also means no addition is left, so the
+                                    ' guide is generated.
+                                    If objCb.DBFEof = True Then
+                                        bPostBack = False
+                                        WBrowser.Document.GetElementById("btnGera").InvokeMember("click")
+                                        'conferir page1 e gerar pdf
+                                        GoTo page1
+                                    End If
+
+                                Case "/simp/"                    'se esta na tela principal
+                                    If RefreshTela Then
+                                        VerificaDadosInicio()
+                                        If cancela Then
+                                            GoTo fim
+                                        Else
+                                            TelaPrincipal_SP()
+                                        End If
+                                    Else
+                                        GoTo TelaDefault
+                                    End If
+
+                                Case Else
+                                    MsgBox(lblStatus.Text, MsgBoxStyle.Critical)
+                            End Select
+
+                        Case 1  'RIO DE JANEIRO
+
+                            Select Case UCase(lblStatus.Text)
+                                Case UCase(PagInicial)
+                                    'se esta na tela principal
+                                    If RefreshTela Then
+                                        VerificaDadosInicio()
+                                        If cancela Then
+                                            GoTo fim
+                                        Else
+                                            DelayCampo(False)
+                                            WBrowser.Document.GetElementById("tipoPagamentoLista").Focus()
+                                            ' Presses Down twice from the list's current
+                                            ' selection, so the result depends on the option
+                                            ' selected when the page loads.
+                                            SendKeys.SendWait("{DOWN 2}")
+                                            DelayCampo(False)
+                                            Timer1.Enabled = True
+
+                                        End If
+                                    End If
+                                Case UCase("HTTP://WWW1.FAZENDA.RJ.GOV.BR/PROJETOGCTBRADESCO/BR/GOV/RJ/SEF/GCT/WEB/EMITIRDOCUMENTOARRECADACAO/INCLUIRDEBITO.DO")
+                                    'codigo que preenche campos...
+                                    DelayCampo(True)
+                                    ' The field is found by position among the inputs, so any
+                                    ' change in the number of inputs on the page shifts it.
+                                    WBrowser.Document.GetElementsByTagName("input").Item(13).Focus()
+                                    WBrowser.Document.GetElementsByTagName("input").Item(13).InvokeMember("click")
+                                Case UCase("HTTP://WWW1.FAZENDA.RJ.GOV.BR/PROJETOGCTBRADESCO/BR/GOV/RJ/SEF/GCT/WEB/EMITIRDOCUMENTOARRECADACAO/BEGIN.DO")
+
+                                    GoTo page1
+                                Case Else
+                                    MsgBox(lblStatus.Text, MsgBoxStyle.Critical)
+                            End Select
+
+                        Case 2 'PARANA
+                            ' Unlike Rio, Minas and Santa Catarina, this match is case-sensitive
+                            ' against the lowercased lblStatus, so PagInicial only matches if it
+                            ' is stored in lowercase.
+                            Select Case lblStatus.Text
+                                Case PagInicial
+                                    If RefreshTela Then
+                                        VerificaDadosInicio()
+                                        If cancela Then
+                                            GoTo fim
+                                        End If
+
+                                        ' The handler is attached each time the start page is
+                                        ' processed.
+                                        WBrowser.Document.GetElementById("b1").AttachEventHandler("onclick", AddressOf PopUpPagina)
+                                        strTela = "PARANA_PRINCIPAL"
+                                        TelaPrincipal_PR()
+                                    End If
+
+                                Case "http://www.grpr.fazenda.pr.gov.br/grpr/emitindo/emitir"
+                                    strTela = "PARANA_TELAGARE"
+                                    EncheTelaGare_PR()
+                                    GoTo page1
+
+                                Case Else
+                                    MsgBox(lblStatus.Text, MsgBoxStyle.Critical)
+                            End Select
+
+                        Case 3 'MINAS GERAIS
+
+                            Select Case lblStatus.Text.ToUpper
+
+                                Case PagInicial.ToUpper
+
+                                    If RefreshTela Then
+                                        VerificaDadosInicio()
+                                        If cancela Then
+                                            GoTo fim
+                                        End If
+                                        TelaPrincipal_MG()
+                                    End If
+                                Case "http://daeonline1.fazenda.mg.gov.br/daeonline/submeteremissaodocumentoarrecadacao.action".ToUpper
+                                    EncheTelaGare_MG()
+
+                                Case "http://daeonline1.fazenda.mg.gov.br/daeonline/salvargeracaodocumentoarrecadacaodaeonline.action".ToUpper
+                                    DelayCampo(True)
+                                    Dim strErro As String
+                                    If IsNothing(WBrowser.Document.GetElementById("errosContainerServidor")) = False Then
+                                        strErro = WBrowser.Document.GetElementById("errosContainerServidor").Children(0).Children(1).OuterText
+                                        MsgBox(strErro, MsgBoxStyle.Critical, "ALERTA")
+                                    Else
+                                        GoTo page1
+                                    End If
+
+                                Case Else
+                                    MsgBox(lblStatus.Text, MsgBoxStyle.Critical)
+                            End Select
+
+                        Case 4 'ESPIRITO SANTO
+                            Select Case lblStatus.Text
+                                Case PagInicial
+                                    If RefreshTela Then
+                                        VerificaDadosInicio()
+                                        If cancela Then
+                                            GoTo fim
+                                        End If
+                                        TelaPrincipal_ES()
+                                    Else
+                                        Dim municipio As String
+                                        If InStr(WBrowser.Document.Body.InnerHtml, "txt_cdseqmunic") > 0 Then
+
+                                            municipio = Grid1(6, iGrid).Value.ToString
+                                            DelayCampo(False)
+                                            WBrowser.Document.GetElementById("txt_cdseqmunic").Focus()
+                                            DelayCampo(False)
+
+                                            Dim inti As Integer
+                                            ' The municipality from grid column 6 is typed one
+                                            ' character at a time into the focused field.
+                                            For inti = 1 To Len(municipio)
+                                                SendKeys.SendWait(Mid(municipio, inti, 1))
+
+                                            Next
+                                            WBrowser.Document.GetElementById("image1").InvokeMember("click")
+
+                                        End If
+                                    End If
+                                Case "http://e-dua.sefaz.es.gov.br/aplicacoes/icms_2.asp"
+                                    DelayCampo(False)
+                                    WBrowser.Document.GetElementById("TXT_RBITM").SetAttribute("value", "2569N")
+                                    WBrowser.Document.GetElementById("TXT_RBITM").InvokeMember("click")
+
+                                Case "http://e-dua.sefaz.es.gov.br/aplicacoes/verifica_dados.asp"
+                                    Dim obs As String
+                                    obs = Grid1(14, iGrid).Value.ToString
+                                    ' At most 255 characters of the note from grid column 14 are
+                                    ' sent.
+                                    If obs.Length > 255 Then obs = obs.Substring(0, 255)
+                                    DelayCampo(False)
+                                    WBrowser.Document.GetElementById("TXT_INFO_COMPLEMENTARES").SetAttribute("value", obs)
+                                    DelayCampo(False)
+                                    WBrowser.Document.GetElementById("image1").InvokeMember("click")
+
+                                Case "http://e-dua.sefaz.es.gov.br/inicio.asp"
+                                    GoTo page1
+
+
+                                Case Else
+                                    MsgBox(lblStatus.Text, MsgBoxStyle.Critical)
+                            End Select
+
+                        Case 5
+                            ' LocalPath is matched without changing case.
+                            Select Case e.Url.LocalPath
+
+                                Case "/scripts/login/login.asp"
+                                    MsgBox("Informe o Usuário e Senha e clique em Avançar.", MsgBoxStyle.Information, "Preenchimento Sefaz Bahia.")
+
+                                Case "/servicos/glme/pedido_glme.asp"
+                                    If RefreshTela Then
+                                        VerificaDadosInicio()
+                                        If cancela Then
+                                            GoTo fim
+                                        Else
+                                            TelaPrincipal_BA()
+                                        End If
+                                    End If
+                                Case Else
+                                    MsgBox(lblStatus.Text, MsgBoxStyle.Critical)
+                            End Select
+
+                        Case 6 'SANTA CATARINA
+
+                            Select Case lblStatus.Text.ToUpper
+
+                                Case PagInicial.ToUpper
+
+                                    If RefreshTela Then
+                                        DelayCampo(False)
+                                        VerificaDadosInicio()
+                                        If cancela Then GoTo fim
+
+                                        WBrowser.Document.GetElementById("Body_Main_Main_pnlReceita_selReceita").SetAttribute("value", "1716")
+
+                                        WBrowser.Document.InvokeScript("__doPostBack", New Object() {"\'ctl00$ctl00$ctl00$Body$Main$Main$pnlReceita$selReceita\'", "\'\'"})
+                                        ' The same page reloads after each postback. nPostBackPage
+                                        ' records which step is done: 1 after the revenue choice,
+                                        ' 2 after the id type, 3 after the form is confirmed.
+                                        nPostBackPage = 1
+                                    Else
+                                        DelayCampo(False)
+                                        Select Case nPostBackPage
+
+                                            Case 1
+                                                WBrowser.Document.GetElementById("Body_Main_Main_pnlnfoContribuintes_selTipoId").SetAttribute("value", "2")
+                                                WBrowser.Document.InvokeScript("__doPostBack", New Object() {"\'ctl00$ctl00$ctl00$Body$Main$Main$pnlnfoContribuintes$selTipoId\'", "\'\'"})
+                                                nPostBackPage = 2
+                                            Case 2
+                                                TelaPrincipal_SC()
+                                                If cancela Then
+                                                    GoTo fim
+                                                Else
+                                                    DelayCampo(True)
+                                                    ' bPararImpressao stops before confirmation, so no
+                                                    ' further steps happen for this process.
+                                                    If Not bPararImpressao Then
+                                                        WBrowser.Document.GetElementById("_ctl0_Confirm").InvokeMember("Click")
+                                                    End If
+                                                End If
+                                                nPostBackPage = 3
+                                            Case 3
+                                                DelayCampo(True)
+                                                If Not bPararImpressao Then
+                                                    WBrowser.Document.GetElementById("_ctl0_Confirm").InvokeMember("Click")
+                                                End If
+                                        End Select
+                                    End If
+                                Case "https://tributario.sef.sc.gov.br/tax.Net/tax.net.emissaodar/ConfirmacaoDAR_ON_LINE.aspx".ToUpper
+                                    DelayCampo(True)
+                                    WBrowser.Document.GetElementById("_ctl0_FormDAR").InvokeMember("Click")
+                                    GoTo page1
+
+                                Case Else
+                                    MsgBox(lblStatus.Text, MsgBoxStyle.Critical)
+                            End Select
+
+                    End Select
+
+                End If
+
+            Catch ex As Exception
+
+                ' Any exception on any page cancels the transfer and shows the full exception
+                ' text.
+                cancela = True
+                MsgBox(ex.ToString, MsgBoxStyle.Critical)
+                GoTo fim
+
+
+            End Try
+        End If
+
+        ' Leaving here instead of through fim keeps bEnviaSiscomex, iGrid and the disabled buttons
+        ' as they are, so the next page load continues the same process.
+        lblStatus.Text = "Concluído"
+        Exit Sub
+
+page1:  'completou as informacoes
+
+        'disparar impressao automatica...
+        If LerINI("CONFIGURACAO", "WEBSERVICE", "", "") <> "" Then
+            Dim strLink As String
+            Dim intWindowID As Integer
+
+            strLink = LerINI("CONFIGURACAO", "WEBSERVICE", "", "")
+            strLink = Replace(strLink, "<PROCESSO>", registro)
+            strLink = Replace(strLink, "<VALOR_ICMS>", Grid1(18, iGrid).Value)
+            intWindowID = Me.Handle.ToInt32
+            OpenDoc(intWindowID, strLink)
+
+        End If
+
+
+        objCb.DBFSelect("rigare")
+        objCb.NtxSelect("rigare")
+
+        KeyOrig = registro.PadRight(12, Space(1))
+        Select Case UCase(Grid1(0, iGrid).Value)
+            Case "LIBERAÇÃO"
+                KeyOrig = KeyOrig + "L"
+            Case "GNRE"
+                KeyOrig = KeyOrig + "G"
+            Case "DECLARAÇÃO"
+                KeyOrig = KeyOrig + "D"
+            Case Else
+                KeyOrig = KeyOrig + "R"
+        End Select
+
+        If AliqICM <> "" Then
+            KeyOrig = KeyOrig + Replace(FormatNumber(AliqICM), ",", ".").PadLeft(5)
+        Else
+            KeyOrig = KeyOrig + Space(5)
+        End If
+        If AliqReducao <> "" Then
+            KeyOrig = KeyOrig + Replace(FormatNumber(AliqReducao), ",", ".").PadLeft(5)
+
+        Else
+            KeyOrig = KeyOrig + Space(5)
+        End If
+
+        objCb.DBFSeek(KeyOrig, "REGISTRO")
+        ' The emission date goes to grid column 2 and to EMISSAO, and the printed counter grows
+        ' only when the rigare record is found.
+        If objCb.FieldGet(objCb.DBFAtual, "Registro").Trim = registro Then
+            Grid1(2, iGrid).Value = Format(Now(), "dd/MM/yyyy")
+            objCb.DBFAtualizar("EMISSAO", Format(Now(), "dd/MM/yyyy"))
+            GaresImpressos = GaresImpressos + 1
+            lblGares.Text = "Gares Impressos " & GaresImpressos & "/" & TotalGares
+        End If
+
+        ' Commit and release run even when no record matched.
+        objCb.Commitall()
+        objCb.Finalizar()
+
+' Every finished, cancelled or failed run ends here. It clears the Siscomex flag, re-enables the
+' buttons and sets iGrid to -1, which ends the page-by-page processing for the selected row.
+fim:
+        bEnviaSiscomex = False
+        mnuAtualizarGrid_Click(sender, e)
+        Cursor = Cursors.Default
+        ' cancela is not cleared here. A cancelled run leaves the completion text unchanged.
+        If cancela = False Then lblload.Text = "TRANSFERÊNCIA CONCLUÍDA"
+        cmdCancelar.Enabled = False
+        cmdIniciar.Enabled = True
+
+        cmdSiscomex.Enabled = True
+
+        ' Only Paraná returns to its start page after a successful guide, unless printing was
+        ' stopped.
+        If cancela = False And cSitePadrao = 2 And bPararImpressao = False Then
+            WBrowser.Navigate(PagInicial)
+        End If
+        iGrid = -1
+
+    End Sub
+
+End Class
