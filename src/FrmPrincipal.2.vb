@@ -5,13 +5,175 @@ Imports Microsoft.VisualBasic.FileIO.FileSystem
 Partial Public Class FrmPrincipal
     Inherits System.Windows.Forms.Form
 
+    Private Sub FrmPrincipal_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
+        LeVariaveis()
+        mnuAtualizarGrid_Click(sender, e)
+        cmdIniciar.Enabled = True
+        WBrowser.Navigate(PagInicial)
+    End Sub
+
+    Private Sub mnuAtualizarGrid_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuAtualizarGrid.Click
+        ' Colunas do grid e os campos do RIGARE de onde vêm; a coluna 0 vem da letra da chave e
+        ' CHAVE, oculta, guarda a chave do registro.
+        Dim cColunas() As String = {"TIPO", "REGISTRO", "EMISSAO", "CNPJ/CPF", "NOME", "ENDERECO", "MUNICIPIO", "UF", "BAIRRO", "TELEFONE", "CNAE", "EMAIL", "CEP", "INSC. ESTADUAL", "OBS", "D.I.", "VAL. RECEITA", "ALIQ. ICMS", "VALOR ICMS", "ALIQ. REDUCAO", "BASE CALCULO", "OBS ADICAO", "VENCIMENTO", "REFERENCIA", "BANCO", "AGENCIA", "Tipo Recolhimento", "DATA PAGTO", "Decl Substitutiva", "CHAVE"}
+        Dim cCampos() As String = {"TIPOGARE", "REGISTRO", "EMISSAO", "CNPJ", "NOME", "ENDERECO", "MUNICIPIO", "UF", "BAIRRO", "TELEFONE", "CNAE", "EMAIL", "CEP", "INSC_EST", "OBS", "DI", "VALOR_REC", "ALIQ_ICMS", "VALOR_ICMS", "ALIQ_RED", "BASE_CALC", "OBS_ADIC", "VENCTO", "REFERENCIA", "BANCO", "AGENCIA", "TIPO_REC", "DATA_PAGTO", "DECL_SUBST"}
+        Dim i As Integer
+        Dim cValor As String
+
+        If dtTabela.Columns.Count = 0 Then
+            For i = 0 To cColunas.Length - 1
+                dcColuna = New DataColumn(cColunas(i))
+                dtTabela.Columns.Add(dcColuna)
+            Next
+            dataset1.Tables.Add(dtTabela)
+            Grid1.DataSource = dtTabela
+            Grid1.Columns("CHAVE").Visible = False
+        End If
+        dtTabela.Rows.Clear()
+
+        AbreTabelasSiscex()
+        If objCb.DBFSelect("rigare") > 0 Then
+            objCb.NtxSelect("rigare")
+            ' DBFGotop doesn't pass over a deleted first record, so each record is checked.
+            objCb.DBFGotop()
+            Do While Not objCb.DBFEof
+                If d4deleted(objCb.DBFAtual) = 0 Then
+                    drLinha = dtTabela.NewRow
+                    For i = 0 To cCampos.Length - 1
+                        cValor = objCb.FieldGet(objCb.DBFAtual, cCampos(i)).Trim
+                        ' Datas vêm sem separador (yyyyMMdd).
+                        If f4type(d4field(objCb.DBFAtual, cCampos(i))) = 68 And cValor <> "" Then cValor = Format(DateSerial(Strings.Left(cValor, 4), Mid(cValor, 5, 2), Strings.Right(cValor, 2)), "dd/MM/yyyy")
+                        drLinha(i) = cValor
+                    Next
+                    Select Case drLinha(0)
+                        Case "L"
+                            drLinha(0) = "LIBERAÇÃO"
+                        Case "G"
+                            drLinha(0) = "GNRE"
+                        Case "D"
+                            drLinha(0) = "DECLARAÇÃO"
+                        Case "X"
+                            drLinha(0) = "DECLARAÇÃO."
+                        Case Else
+                            drLinha(0) = "RECOLHIMENTO"
+                    End Select
+                    drLinha("CHAVE") = objCb.FieldGet(objCb.DBFAtual, "REGISTRO") & objCb.FieldGet(objCb.DBFAtual, "TIPOGARE") & objCb.FieldGet(objCb.DBFAtual, "ALIQ_ICMS") & objCb.FieldGet(objCb.DBFAtual, "ALIQ_RED")
+                    dtTabela.Rows.Add(drLinha)
+                End If
+                objCb.DBFSkip()
+            Loop
+        End If
+        objCb.Finalizar()
+
+        TotalGares = dtTabela.Rows.Count
+        lblGares.Text = "Gares Impressos " & GaresImpressos & "/" & TotalGares
+    End Sub
+
+    Private Sub RecarregarSiteToolStripMenuItem_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles RecarregarSiteToolStripMenuItem.Click
+        WBrowser.Navigate(PagInicial)
+    End Sub
+
+    Private Sub mnuDeletarGare_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuDeletarGare.Click
+        If Grid1.CurrentRow Is Nothing Then Exit Sub
+
+        AbreTabelasSiscex()
+        objCb.DBFSelect("rigare")
+        objCb.NtxSelect("rigare")
+        objCb.DBFSeek(Grid1("CHAVE", Grid1.CurrentRow.Index).Value, "REGISTRO")
+        If Not objCb.DBFEof Then
+            objCb.dbfExcluir(True, "Deseja excluir a guia " & Grid1(0, Grid1.CurrentRow.Index).Value & " do processo " & Grid1(1, Grid1.CurrentRow.Index).Value & "?")
+        End If
+        objCb.Commitall()
+        objCb.Finalizar()
+        mnuAtualizarGrid_Click(sender, e)
+    End Sub
+
+    Private Sub ConfiguraçõesToolStripMenuItem_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ConfiguraçõesToolStripMenuItem.Click
+        Dim frm As New frmConfig
+        frm.ShowDialog()
+        mnuAtualizarGrid_Click(sender, e)
+        WBrowser.Navigate(PagInicial)
+    End Sub
+
+    Private Sub cmdIniciar_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdIniciar.Click
+        If Grid1.CurrentRow Is Nothing Then Exit Sub
+        iGrid = Grid1.CurrentRow.Index
+        cancela = False
+        bPostBack = False
+        bEditaAdicao = False
+        bApagaAdicao = False
+        bPostBackTratTrib = False
+        nPostBackPage = 0
+        RefreshTela = True
+        AbreTabelasSiscex()
+        cmdIniciar.Enabled = False
+        cmdSiscomex.Enabled = False
+        cmdCancelar.Enabled = True
+        Cursor = Cursors.WaitCursor
+        WBrowser.Navigate(PagInicial)
+    End Sub
+
+    Private Sub cmdCancelar_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdCancelar.Click
+        cancela = True
+        WBrowser.Stop()
+        bEnviaSiscomex = False
+        Cursor = Cursors.Default
+        cmdCancelar.Enabled = False
+        cmdIniciar.Enabled = True
+        cmdSiscomex.Enabled = True
+        iGrid = -1
+    End Sub
+
+    ' Copia a linha escolhida do grid para os campos usados no preenchimento dos sites.
+    Private Sub VerificaDadosInicio()
+        RefreshTela = False
+        If iGrid < 0 Or iGrid >= Grid1.Rows.Count Then
+            MsgBox("Selecione um Registro para Enviar.", MsgBoxStyle.Information)
+            cancela = True
+            Exit Sub
+        End If
+        registro = Grid1("REGISTRO", iGrid).Value
+        CnpjCpf = Grid1("CNPJ/CPF", iGrid).Value
+        Nome = Grid1("NOME", iGrid).Value
+        endereco = Grid1("ENDERECO", iGrid).Value
+        municipio = Grid1("MUNICIPIO", iGrid).Value
+        uf = Grid1("UF", iGrid).Value
+        Bairro = Grid1("BAIRRO", iGrid).Value
+        telefone = Grid1("TELEFONE", iGrid).Value
+        cnae = Grid1("CNAE", iGrid).Value
+        email = Grid1("EMAIL", iGrid).Value
+        obs = Grid1("OBS", iGrid).Value
+        cep = Grid1("CEP", iGrid).Value
+        InscEstadual = Grid1("INSC. ESTADUAL", iGrid).Value
+        DI = Grid1("D.I.", iGrid).Value
+        ValorReceita = Grid1("VAL. RECEITA", iGrid).Value
+        AliqICM = Grid1("ALIQ. ICMS", iGrid).Value
+        AliqReducao = Grid1("ALIQ. REDUCAO", iGrid).Value
+        BaseCalculo = Grid1("BASE CALCULO", iGrid).Value
+        obsAdicao = Grid1("OBS ADICAO", iGrid).Value
+        dtVencto = Grid1("VENCIMENTO", iGrid).Value
+        dtReferencia = Grid1("REFERENCIA", iGrid).Value
+    End Sub
+
+    Private Sub Timer1_Tick(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Timer1.Tick
+        If bEnviaSiscomex Then
+            Throw New NotImplementedException() ' Siscomex
+        Else
+            Throw New NotImplementedException() ' Rio de Janeiro
+        End If
+    End Sub
+
+    Private Sub SairToolStripMenuItem_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles SairToolStripMenuItem.Click
+        Me.Close()
+    End Sub
+
 
     ''' <summary>
     ''' This handler works as a page-by-page state machine. Each load does one step (fill, click or
     ''' postback) and returns, and the next DocumentCompleted carries on. Flags such as bPostBack,
     ''' bEditaAdicao, bApagaAdicao and nPostBackPage carry the step between loads.
     ''' </summary>
-    Private Sub WBrowser_DocumentCompleted(ByVal sender As Object, ByVal e As System.Windows.Forms.WebBrowserDocumentCompletedEventArgs)
+    Private Sub WBrowser_DocumentCompleted(ByVal sender As Object, ByVal e As System.Windows.Forms.WebBrowserDocumentCompletedEventArgs) Handles WBrowser.DocumentCompleted
         Dim bTem As Boolean
         Dim KeyOrig As String
 
