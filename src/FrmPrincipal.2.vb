@@ -157,9 +157,21 @@ Partial Public Class FrmPrincipal
 
     Private Sub Timer1_Tick(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Timer1.Tick
         If bEnviaSiscomex Then
-            Throw New NotImplementedException() ' Siscomex
+            RespondeMsgboxSiscomex()
         Else
-            Throw New NotImplementedException() ' Rio de Janeiro
+            ' Rio de Janeiro: com o tipo de pagamento escolhido, preenche a guia e inclui o débito.
+            Timer1.Enabled = False
+            PreencheWebBrowser(WBrowser, "cnpj", CnpjCpf, "value", "", True)
+            DelayCampo(False)
+            PreencheWebBrowser(WBrowser, "inscricao", InscEstadual, "value", "", True)
+            DelayCampo(False)
+            PreencheWebBrowser(WBrowser, "referencia", dtReferencia, "value", "", True)
+            DelayCampo(False)
+            PreencheWebBrowser(WBrowser, "vencimento", dtVencto, "value", "", True)
+            DelayCampo(False)
+            PreencheWebBrowser(WBrowser, "valor", ValorReceita, "value", "", True)
+            DelayCampo(False)
+            WBrowser.Document.GetElementById("incluir").InvokeMember("click")
         End If
     End Sub
 
@@ -167,6 +179,215 @@ Partial Public Class FrmPrincipal
         Me.Close()
     End Sub
 
+    ' Página inicial (/simp/): o CNPJ/CPF do importador.
+    Private Sub TelaPrincipal_SP()
+        DelayCampo(False)
+        PreencheWebBrowser(WBrowser, "txtCnpj", CnpjCpf, "value", "", True)
+        WBrowser.Document.GetElementById("btnEntrar").InvokeMember("click")
+    End Sub
+
+    ' Primeiro formulário (action inicial.aspx): a D.I. e a inscrição estadual.
+    Private Sub EncheTela1_SP()
+        PreencheWebBrowser(WBrowser, "txtDI", DI, "value", "", True)
+        DelayCampo(False)
+        PreencheWebBrowser(WBrowser, "txtIE", InscEstadual, "value", "", True)
+        DelayCampo(False)
+        WBrowser.Document.GetElementById("btnAvancar").InvokeMember("click")
+    End Sub
+
+    ' Formulário da GARE ou da DARE; também o final do da GNRE. O site quer a vírgula decimal.
+    Private Sub EncheTelaGare_SP()
+        DelayCampo(False)
+        PreencheWebBrowser(WBrowser, "txtNome", Nome, "value", "", True)
+        PreencheWebBrowser(WBrowser, "txtVencimento", dtVencto, "value", "", True)
+        PreencheWebBrowser(WBrowser, "txtReferencia", dtReferencia, "value", "", True)
+        PreencheWebBrowser(WBrowser, "txtValor", Replace(ValorReceita, ".", ","), "value", "", True)
+        PreencheWebBrowser(WBrowser, "txtObs", obs, "value", "", True)
+        DelayCampo(False)
+        WBrowser.Document.GetElementById("btnConfirmar").InvokeMember("click")
+    End Sub
+
+    ' Formulário da GNRE: a UF favorecida e os campos da GARE.
+    Private Sub EncheTelaGNRE_SP()
+        DelayCampo(False)
+        PreencheWebBrowser(WBrowser, "txtUf", uf, "value", "", True)
+        EncheTelaGare_SP()
+    End Sub
+
+    ' Formulário da Guia de Liberação; as adições vêm depois, uma por página (EncheAdicoes_SP).
+    Private Sub EncheTelaLiberacao_SP()
+        DelayCampo(False)
+        PreencheWebBrowser(WBrowser, "txtNome", Nome, "value", "", True)
+        PreencheWebBrowser(WBrowser, "txtBase", Replace(BaseCalculo, ".", ","), "value", "", True)
+        PreencheWebBrowser(WBrowser, "txtObs", obs, "value", "", True)
+        DelayCampo(False)
+        WBrowser.Document.GetElementById("btnConfirmar").InvokeMember("click")
+    End Sub
+
+    ' Inclui na guia a adição do registro atual do rigar2. Sem postback de tratamento tributário,
+    ' a próxima página segue para o próximo registro.
+    Private Sub EncheAdicoes_SP()
+        DelayCampo(False)
+        PreencheWebBrowser(WBrowser, "txtAdicao", objCb.FieldGet(objCb.DBFAtual, "ADICAO").Trim, "value", "", True)
+        PreencheWebBrowser(WBrowser, "txtTratamento", objCb.FieldGet(objCb.DBFAtual, "TRAT_TRIB").Trim, "value", "", True)
+        PreencheWebBrowser(WBrowser, "txtValorAdicao", Replace(objCb.FieldGet(objCb.DBFAtual, "VALOR_TOT").Trim, ".", ","), "value", "", True)
+        DelayCampo(False)
+        WBrowser.Document.GetElementById("btnIncluir").InvokeMember("click")
+        bPostBack = True
+        bPostBackTratTrib = False
+    End Sub
+
+    ' Paraná: receita e contribuinte na tela inicial; b1 abre a guia (PopUpPagina a mantém no WBrowser).
+    Private Sub TelaPrincipal_PR()
+        DelayCampo(False)
+        PreencheWebBrowser(WBrowser, "receita", "1015", "value", "", True)
+        DelayCampo(False)
+        PreencheWebBrowser(WBrowser, "cnpj", CnpjCpf, "value", "", True)
+        DelayCampo(False)
+        WBrowser.Document.GetElementById("b1").InvokeMember("click")
+    End Sub
+
+    ' O site abre a guia numa nova janela (target do form); sem o target ela abre no próprio WBrowser.
+    Private Sub PopUpPagina(ByVal sender As Object, ByVal e As EventArgs)
+        If strTela = "PARANA_PRINCIPAL" Then WBrowser.Document.Forms(0).SetAttribute("target", "")
+    End Sub
+
+    ' Paraná: preenche a guia e a gera; o site a abre numa nova janela, para impressão.
+    Private Sub EncheTelaGare_PR()
+        DelayCampo(False)
+        PreencheWebBrowser(WBrowser, "referencia", dtReferencia, "value", "", True)
+        DelayCampo(False)
+        PreencheWebBrowser(WBrowser, "vencimento", dtVencto, "value", "", True)
+        DelayCampo(False)
+        PreencheWebBrowser(WBrowser, "valor", ValorReceita, "value", "", True)
+        DelayCampo(False)
+        WBrowser.Document.GetElementById("gerar").InvokeMember("click")
+    End Sub
+
+    ' Minas Gerais: escolhe a receita e avança para os dados do documento.
+    Private Sub TelaPrincipal_MG()
+        DelayCampo(False)
+        PreencheWebBrowser(WBrowser, "codigoReceita", "0316", "value", "", True)
+        DelayCampo(False)
+        WBrowser.Document.GetElementById("btnAvancar").InvokeMember("click")
+    End Sub
+
+    ' Minas Gerais: preenche os dados do documento e o gera.
+    Private Sub EncheTelaGare_MG()
+        DelayCampo(False)
+        PreencheWebBrowser(WBrowser, "numeroIdentificacao", CnpjCpf, "value", "", True)
+        DelayCampo(False)
+        PreencheWebBrowser(WBrowser, "periodoReferencia", dtReferencia, "value", "", True)
+        DelayCampo(False)
+        PreencheWebBrowser(WBrowser, "dataVencimento", dtVencto, "value", "", True)
+        DelayCampo(False)
+        PreencheWebBrowser(WBrowser, "valorPrincipal", ValorReceita, "value", "", True)
+        DelayCampo(False)
+        WBrowser.Document.GetElementById("btnGerar").InvokeMember("click")
+    End Sub
+
+    ' Espírito Santo: informa o contribuinte e avança; a resposta, no mesmo endereço, pede o município.
+    Private Sub TelaPrincipal_ES()
+        DelayCampo(False)
+        PreencheWebBrowser(WBrowser, "txt_nrcpfcnpj", CnpjCpf, "value", "", True)
+        DelayCampo(False)
+        WBrowser.Document.GetElementById("image1").InvokeMember("click")
+    End Sub
+
+    ' Bahia: preenche o pedido da GLME; o envio fica com o usuário.
+    Private Sub TelaPrincipal_BA()
+        DelayCampo(False)
+        PreencheWebBrowser(WBrowser, "cnpj", CnpjCpf, "value", "", True)
+        DelayCampo(False)
+        PreencheWebBrowser(WBrowser, "inscricao", InscEstadual, "value", "", True)
+        DelayCampo(False)
+        PreencheWebBrowser(WBrowser, "di", DI, "value", "", True)
+        DelayCampo(False)
+        PreencheWebBrowser(WBrowser, "valor", ValorReceita, "value", "", True)
+    End Sub
+
+    ' Santa Catarina: preenche o DAR (identificação por CNPJ, escolhida no postback anterior).
+    Private Sub TelaPrincipal_SC()
+        If CnpjCpf = "" Then
+            MsgBox("O processo " & registro & " não tem CNPJ: o DAR não pode ser preenchido.", MsgBoxStyle.Critical)
+            cancela = True
+            Exit Sub
+        End If
+        DelayCampo(False)
+        PreencheWebBrowser(WBrowser, "txtIdentificacao", CnpjCpf, "value", "", True)
+        DelayCampo(False)
+        PreencheWebBrowser(WBrowser, "txtReferencia", dtReferencia, "value", "", True)
+        DelayCampo(False)
+        PreencheWebBrowser(WBrowser, "txtVencimento", dtVencto, "value", "", True)
+        DelayCampo(False)
+        PreencheWebBrowser(WBrowser, "txtValor", ValorReceita, "value", "", True)
+        DelayCampo(False)
+        PreencheWebBrowser(WBrowser, "txtInfo", obs, "value", "", True)
+    End Sub
+
+    Private Const cLoginSiscomex As String = "https://www1c.siscomex.receita.fazenda.gov.br/siscomexImpweb-7/login_cert.jsp"
+
+    Private Sub lblload_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles lblload.Click
+        cmdSiscomex.Visible = True
+    End Sub
+
+    ' Declaração do ICMS da guia escolhida no Siscomex, a partir da página de login.
+    Private Sub cmdSiscomex_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdSiscomex.Click
+        If Grid1.CurrentRow Is Nothing Then Exit Sub
+        iGrid = Grid1.CurrentRow.Index
+        bEnviaSiscomex = True
+        cancela = False
+        cTextoMsgbox = ""
+        ' De que filho de id-sistema VerificaUsuario lê o usuário depende da versão do navegador.
+        BrowserVer = WBrowser.Version.Major
+        ' O recibo vem num alert da página, que só aparece com os diálogos do navegador liberados.
+        WBrowser.ScriptErrorsSuppressed = False
+        AbreTabelasSiscex()
+        cmdIniciar.Enabled = False
+        cmdSiscomex.Enabled = False
+        cmdCancelar.Enabled = True
+        Cursor = Cursors.WaitCursor
+        WBrowser.Navigate(cLoginSiscomex)
+    End Sub
+
+    ' Usuário logado no Siscomex ("nome - documento") diferente do guardado: avisa, esquece o
+    ' guardado e encerra a sessão, voltando ao login. A navegação vem antes do aviso, para que a
+    ' página não siga sozinha enquanto ele está aberto.
+    Private Sub VerificaUsuario(ByVal cUsuario As String)
+        Dim cAviso As String
+
+        If cUsuario = cNomeUsuario & " - " & cDocumentoUsuario Then Exit Sub
+        cAviso = "O usuário logado no Siscomex (" & cUsuario & ") não é o mesmo das declarações anteriores (" & cNomeUsuario & " - " & cDocumentoUsuario & "). Faça o login novamente."
+        cNomeUsuario = ""
+        cDocumentoUsuario = ""
+        WBrowser.Navigate(cLoginSiscomex & "?sair=S")
+        MsgBox(cAviso, MsgBoxStyle.Exclamation)
+    End Sub
+
+    ' Timer1 na declaração: com a caixa de mensagem da página aberta, copia seu texto para
+    ' cTextoMsgbox, aperta o botão cTextoBotao e para o timer. Com Ctrl+C a caixa do Mono põe na
+    ' área de transferência título, texto e botões entre linhas de hífens. O Ctrl+C (WM_KEYDOWN)
+    ' vai direto ao botão focado: o SendKeys do Mono entrega as teclas à janela ativa que o
+    ' gerenciador de janelas indica, e sob o Xvfb não há nenhum.
+    Private Sub RespondeMsgboxSiscomex()
+        Dim frm As Form
+        Dim ctl As Control
+
+        For Each frm In Application.OpenForms
+            If frm.Modal Then
+                For Each ctl In frm.Controls
+                    If TypeOf ctl Is Button And ctl.Text = cTextoBotao Then
+                        ctl.PreProcessMessage(Message.Create(ctl.Handle, &H100, New IntPtr(Keys.Control Or Keys.C), IntPtr.Zero))
+                        cTextoMsgbox = Split(Clipboard.GetText, "---------------------------")(2).Trim
+                        Timer1.Enabled = False
+                        WBrowser.ScriptErrorsSuppressed = True
+                        CType(ctl, Button).PerformClick()
+                        Exit Sub
+                    End If
+                Next
+            End If
+        Next
+    End Sub
 
     ''' <summary>
     ''' This handler works as a page-by-page state machine. Each load does one step (fill, click or
@@ -1014,6 +1235,8 @@ SemAlteracao:
                                     If IsNothing(WBrowser.Document.GetElementById("errosContainerServidor")) = False Then
                                         strErro = WBrowser.Document.GetElementById("errosContainerServidor").Children(0).Children(1).OuterText
                                         MsgBox(strErro, MsgBoxStyle.Critical, "ALERTA")
+                                        cancela = True
+                                        GoTo fim
                                     Else
                                         GoTo page1
                                     End If

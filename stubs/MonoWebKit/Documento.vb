@@ -53,6 +53,13 @@ Namespace Mono.WebKit
             Return textos
         End Function
 
+        ''' <summary>The address a meta refresh leads to, or Nothing.</summary>
+        Friend Function Renovacao() As Uri
+            Dim meta = Dom.QuerySelectorAll("meta").FirstOrDefault(Function(m) String.Equals(m.GetAttribute("http-equiv"), "refresh", StringComparison.OrdinalIgnoreCase))
+            Dim destino = Regex.Match(If(meta?.GetAttribute("content"), ""), "url\s*=\s*['""]?([^'""]+)", RegexOptions.IgnoreCase)
+            Return If(destino.Success, New Uri(Endereco, destino.Groups(1).Value.Trim()), Nothing)
+        End Function
+
         Public Function InvokeScript(script As String) As String Implements IDocument.InvokeScript
             Dim m = Regex.Match(script, "^eval \('(\w+)\((.*)\)'\);$", RegexOptions.Singleline)
             If m.Success Then Executa(m.Groups(1).Value, m.Groups(2).Value)
@@ -122,6 +129,13 @@ Namespace Mono.WebKit
                 If quem.GetAttribute("type")?.ToLower() = "image" Then campos.Add(botao & ".x", "0") : campos.Add(botao & ".y", "0")
             End If
             Dim destino As New Uri(Endereco, If(form.GetAttribute("action"), ""))
+            ' target="_blank": as in Internet Explorer a new window loads the answer (the control
+            ' raises NewWindow) and this page stays; no such window is shown here.
+            If form.GetAttribute("target") = "_blank" Then
+                Navegador.AbreJanela()
+                Sites.Responder(destino, If(form.GetAttribute("method"), "GET").ToUpper(), campos)
+                Return
+            End If
             If If(form.GetAttribute("method"), "").ToUpper() = "POST" Then
                 Navegador.Navega(destino, "POST", campos)
             Else

@@ -41,6 +41,10 @@ Namespace Mono.WebKit
             For Each texto In alertas
                 RaiseEvent Alert(Me, New AlertEventArgs With {.Type = DialogType.Alert, .Title = "Mensagem da página da web", .Text = texto})
             Next
+            ' A meta refresh moves on by itself once the page has loaded; a load asked for in
+            ' DocumentCompleted comes later and takes its place.
+            Dim seguinte = doc.Renovacao()
+            If seguinte IsNot Nothing Then Navega(seguinte, "GET", Nothing)
             RaiseEvent LoadFinished(Me, New LoadFinishedEventArgs(url.AbsoluteUri))
         End Sub
 
