@@ -36,7 +36,6 @@ Public Class SiscomexTests
         Resposta = DialogResult.None
         AddHandler frm.Timer1.Tick, Sub() If Not frm.Timer1.Enabled Then Resposta = DialogResult.OK
         Declara(frm)
-        Entra(frm, "FULANO DE TAL", "11111111111")
         Espera(Function() frm.cmdSiscomex.Enabled)
 
         Dim cLinha As String = Saida.ToString

@@ -1,16 +1,23 @@
 ' Stand-in for Siscomex Importação web, www1c.siscomex.receita.fazenda.gov.br: the sign-in
-' (login_cert.jsp, no password check), the start pages and the ICMS declaration, whose receipt
+' (login_cert.jsp: the certificate's holder, or the form's user, no password check), the start pages and the ICMS declaration, whose receipt
 ' comes as the page's alert. The signed-in user ("name - document") lives in this module.
 Public Module SiteSiscomex
 
+    Private Const cCertificado As String = "FULANO DE TAL - 11111111111"
     Private cUsuario As String = ""
 
     Public Function Responder(ByRef url As Uri, ByVal metodo As String, ByVal campos As NameValueCollection) As String
         Select Case url.AbsolutePath.ToLower
             Case "/siscomeximpweb-7/login_cert.jsp"
-                ' The form signs in whoever it is given; "sair" ends the session.
-                If campos("nome") & "" <> "" And campos("documento") & "" <> "" Then cUsuario = campos("nome") & " - " & campos("documento")
-                If campos("sair") IsNot Nothing Then cUsuario = ""
+                ' Without a session the page signs in the holder of this machine's certificate; the
+                ' form signs in whoever it is given; "sair" ends the session.
+                If campos("sair") IsNot Nothing Then
+                    cUsuario = ""
+                ElseIf campos("nome") & "" <> "" And campos("documento") & "" <> "" Then
+                    cUsuario = campos("nome") & " - " & campos("documento")
+                ElseIf cUsuario = "" Then
+                    cUsuario = cCertificado
+                End If
                 Dim cLogado As String = ""
                 If cUsuario <> "" Then cLogado = "<p id=""cpfsenha"">" & Net.WebUtility.HtmlEncode(cUsuario) & "</p><a href=""/siscomexImpweb-7/inicio.html"">Siscomex Importação</a>"
                 Return "<html><body>" & cLogado & "<form method=""post"" action=""login_cert.jsp"">Nome <input id=""nome"" name=""nome""> CPF <input id=""documento"" name=""documento""> <input type=""submit"" id=""entrar"" name=""entrar"" value=""Entrar""></form></body></html>"
