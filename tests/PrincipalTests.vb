@@ -22,6 +22,18 @@ Public Class PrincipalTests
     End Sub
 
     <Fact>
+    Public Sub RecarregarSiteVoltaAoInicio()
+        NovoSiscex()
+        Dim frm = AbrePrincipal()
+        Espera(Function() frm.WBrowser.Document IsNot Nothing)
+        frm.WBrowser.Navigate(PagInicial & "default.aspx")
+        Espera(Function() frm.WBrowser.Url.AbsolutePath = "/simp/default.aspx")
+        frm.RecarregarSiteToolStripMenuItem.PerformClick()
+        Espera(Function() frm.WBrowser.Url.ToString = PagInicial)
+        frm.Close()
+    End Sub
+
+    <Fact>
     Public Sub DeletarGareSoComConfirmacao()
         NovoSiscex()
         Dim frm = AbrePrincipal()
