@@ -141,8 +141,14 @@ Module modGeral
         If cEvento <> "" Then elemento.InvokeMember(cEvento)
     End Sub
 
+    ' Abre o link no navegador do usuário; no Linux o Mono não abre endereços pelo Process.Start,
+    ' então passa pelo xdg-open (que usa o comando de $BROWSER quando não há desktop).
     Public Sub OpenDoc(ByVal nJanela As Integer, ByVal cLink As String)
-        Process.Start(cLink)
+        If Environment.OSVersion.Platform = PlatformID.Unix Then
+            Process.Start("xdg-open", """" & cLink & """")
+        Else
+            Process.Start(cLink)
+        End If
     End Sub
 
 End Module

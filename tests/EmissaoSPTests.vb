@@ -87,4 +87,23 @@ Public Class EmissaoSPTests
         frm.Close()
     End Sub
 
+    ' With WEBSERVICE set, page1 opens the guide's link through xdg-open, which hands it to the
+    ' command in $BROWSER: here a script that records the address. The guide is still recorded.
+    <Fact>
+    Public Sub WebServiceAbreLinkDaGuia()
+        Dim frm = AbreSP()
+        Dim cLink = IO.Path.Combine(Environment.CurrentDirectory, "link.txt")
+        Dim cNavegador = IO.Path.Combine(Environment.CurrentDirectory, "navegador")
+        IO.File.WriteAllText(cNavegador, "#!/bin/sh" & vbLf & "echo ""$1"" > """ & cLink & ".tmp"" && mv """ & cLink & ".tmp"" """ & cLink & """" & vbLf)
+        Process.Start("chmod", "+x " & cNavegador).WaitForExit()
+        Environment.SetEnvironmentVariable("BROWSER", cNavegador)
+        GravarIni("CONFIGURACAO", "WEBSERVICE", "http://localhost:8765/imprime?processo=<PROCESSO>&icms=<VALOR_ICMS>", "")
+        Emite(frm, 0)
+        GuiaEmitida("GARE")
+        AssertaGravada(frm, 0)
+        Espera(Function() IO.File.Exists(cLink))
+        Assert.Equal("http://localhost:8765/imprime?processo=000001/26&icms=" & frm.Grid1(18, 0).Value, IO.File.ReadAllText(cLink).Trim)
+        frm.Close()
+    End Sub
+
 End Class
