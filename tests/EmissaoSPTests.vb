@@ -102,7 +102,7 @@ Public Class EmissaoSPTests
         GuiaEmitida("GARE")
         AssertaGravada(frm, 0)
         Espera(Function() IO.File.Exists(cLink))
-        Assert.Equal("http://localhost:8765/imprime?processo=000001/26&icms=" & frm.Grid1(18, 0).Value, IO.File.ReadAllText(cLink).Trim)
+        Assert.Equal("http://localhost:8765/imprime?processo=000001/26&icms=1830.5", IO.File.ReadAllText(cLink).Trim)
         frm.Close()
     End Sub
 
