@@ -969,7 +969,7 @@ SemAlteracao:
                                             Exit Sub
                                         End If
                                     Else
-                                        If InStr(1, WBrowser.Document.Body.Parent.InnerHtml, "lblErro", vbTextCompare) <> 0 Then
+                                        If InStr(1, WBrowser.Document.Body.Parent.InnerHtml, "lblErro", vbTextCompare) <> 0 AndAlso WBrowser.Document.GetElementById("lblErro").InnerHtml.Trim <> "" Then
 
                                             MsgBox(WBrowser.Document.GetElementById("lblErro").InnerHtml, MsgBoxStyle.Critical, "Mensagem do site do Sefaz")
                                             cancela = True

@@ -61,15 +61,15 @@ Friend Class clsCodeBase
 		End If
 		
 		If sentidoT = "ASC" Then
-			' DBFGotop and DBFGoBottom do not skip deleted records, so the first record compared
-			' may be deleted; only DBFSkip passes over them.
+			' DBFGotop and DBFGoBottom do not skip deleted records, so a deleted record they land
+			' on is not taken as a match; only DBFSkip passes over them.
 			Call objCb.DBFGotop()
 			Do While Not objCb.DBFEof
 				varCampoTmp = objCb.FieldGet(objCb.DBFAtual, Campo)
 				varVarreTmp = varCampoTmp
 				' Late-bound comparison of the FieldGet text with chave; a numeric key makes VB
 				' compare the text as a number.
-				If varVarreTmp = chave Then
+				If varVarreTmp = chave And d4deleted(objCb.DBFAtual) = 0 Then
 					LocateFor = True
 					Exit Function
 				End If
@@ -80,7 +80,7 @@ Friend Class clsCodeBase
 			Do While Not objCb.DBFBof
 				varCampoTmp = objCb.FieldGet(objCb.DBFAtual, Campo)
 				varVarreTmp = varCampoTmp
-				If varVarreTmp = chave Then
+				If varVarreTmp = chave And d4deleted(objCb.DBFAtual) = 0 Then
 					LocateFor = True
 					Exit Function
 				End If
@@ -146,7 +146,7 @@ Friend Class clsCodeBase
 		Dim cCampoT, cValorT As Short '?? não lembro o que eh isto
 		Dim i As Short
 		
-		If DBFAtual = 0 Then
+		If DBFAtual <= 0 Then
 			'Semaforo vermelho !!! Pára o carrinho
 			Call MsgBox("Não é possível fazer inclusão, não há .dbf selecionado", MsgBoxStyle.Critical, "DBFIncluir()")
 			Exit Sub
@@ -161,6 +161,10 @@ Friend Class clsCodeBase
 		'avalia o bloqueio, ao tentar o bloqueio exclusivo este deve ter sido avaliado dentro da função que chama a inclusão
 		'obs: já executa as funçes d4flush(), d4ltrunc e f4flush
 		ret = d4appendStart(DBFAtual, 0)
+		If ret <> 0 Then
+			Call MsgBox("Não foi possível incluir o registro", MsgBoxStyle.Critical, "DBFIncluir()")
+			Exit Sub
+		End If
 		' Clears the record buffer so fields not listed in cCampo are stored blank.
 		Call d4blank(DBFAtual)
 		
@@ -171,6 +175,7 @@ Friend Class clsCodeBase
 		Next 
 		
 		ret = d4append(DBFAtual)
+		If ret <> 0 Then Call MsgBox("Não foi possível incluir o registro", MsgBoxStyle.Critical, "DBFIncluir()")
 		ret = d4unlock(DBFAtual) 'desnecessário, já que conforme relalmente (são diferentes as diretrizes)
 	End Sub
 	
@@ -194,9 +199,9 @@ Friend Class clsCodeBase
 		End If
 		If WSkip < 0 Then
 			'UPGRADE_WARNING: Couldn't resolve default property of object d4deleted(). Click for more: 'ms-help://MS.VSCC.v90/dv_commoner/local/redirect.htm?keyword="6A50421D-15FE-4896-8A1B-2EC21E9037B2"'
-			'UPGRADE_WARNING: Couldn't resolve default property of object d4eof(). Click for more: 'ms-help://MS.VSCC.v90/dv_commoner/local/redirect.htm?keyword="6A50421D-15FE-4896-8A1B-2EC21E9037B2"'
+			'UPGRADE_WARNING: Couldn't resolve default property of object d4bof(). Click for more: 'ms-help://MS.VSCC.v90/dv_commoner/local/redirect.htm?keyword="6A50421D-15FE-4896-8A1B-2EC21E9037B2"'
 			'UPGRADE_WARNING: Couldn't resolve default property of object d4skip(). Click for more: 'ms-help://MS.VSCC.v90/dv_commoner/local/redirect.htm?keyword="6A50421D-15FE-4896-8A1B-2EC21E9037B2"'
-			Do While d4deleted(DBFAtual) And (d4eof(DBFAtual) = 0)
+			Do While d4deleted(DBFAtual) And (d4bof(DBFAtual) = 0)
 				ret = d4skip(DBFAtual, WSkip)
 			Loop 
 		End If
@@ -324,7 +329,8 @@ Friend Class clsCodeBase
 		
 		If DBFAtual <= 0 Then
 			Call MsgBox("DBFSeek - não há .dbf definido", MsgBoxStyle.Information, "DBFSeek()")
-            DBFSeek = -1
+            DBFSeek = 0
+			DBFEof = True
 			Exit Function
 		End If
 		' Any nonzero d4seek result is reported as not found with DBFEof set; only 0 goes on to
@@ -379,8 +385,8 @@ Friend Class clsCodeBase
 					End If
 					
 				End If
-				' CInt(True) is -1, so a successful seek returns -1 and a miss returns 0, the same
-				' -1 the no-table guard above returns.
+				' CInt(True) is -1, so a successful seek returns -1 and a miss returns 0, as the
+				' no-table guard above does.
 				DBFSeek = CInt(boolAchou)
 				DBFEof = IIf(boolAchou, False, True)
 				

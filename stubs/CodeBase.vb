@@ -1,7 +1,8 @@
 ' Stand-in for the CodeBase dBASE library (a Windows DLL that can't be had here): the calls that
 ' clsCodeBase makes, reading and writing dBASE III .dbf files (memo text from the .dbt) for real.
 ' A Clipper .ntx is read only for its key expression (field names joined by +); the records are
-' kept in that key's order here. Handles are integers; 0 means failure.
+' kept in that key's order here. Handles are integers; 0 means failure. An append that can't be
+' written returns -1.
 Public Module CodeBase
 
     Private Class Tabela
@@ -243,7 +244,12 @@ Public Module CodeBase
         t.Registros.Add(t.Novo)
         t.Novo = Nothing
         t.Ordem = Nothing
-        GravaRegistro(t, t.Registros.Count - 1)
+        Try
+            GravaRegistro(t, t.Registros.Count - 1)
+        Catch ex As IO.IOException
+            t.Registros.RemoveAt(t.Registros.Count - 1)
+            Return -1
+        End Try
         OrdenaTabela(t)
         t.Posicao = t.Ordem.IndexOf(t.Registros.Count - 1)
         Return 0

@@ -74,4 +74,41 @@ Public Class CodeBaseTests
         cb.Finalizar()
     End Sub
 
+    ' LocateFor passes over a deleted record, also when it is the first in key order: the ascending
+    ' search does not report it, and the descending one stops at the top.
+    <Fact>
+    Public Sub LocateForPassaPorExcluidos()
+        NovoSiscex()
+        Dim cb = Abre("rigare")
+        cb.DBFGotop()
+        cb.dbfExcluir()
+        Assert.False(cb.LocateFor(cb, "REGISTRO", "000001/26   "))
+        Assert.True(cb.LocateFor(cb, "REGISTRO", "000002/26   ", "DESC"))
+        Dim busca = Threading.Tasks.Task.Run(Function() cb.LocateFor(cb, "REGISTRO", "000099/26   ", "DESC"))
+        Assert.True(busca.Wait(5000))
+        Assert.False(busca.Result)
+        Assert.True(cb.DBFBof)
+        cb.Finalizar()
+    End Sub
+
+    ' With no table selected, a seek is a miss and an insertion is refused; an insertion that the
+    ' table can't take is reported.
+    <Fact>
+    Public Sub SemTabelaOuSemGravacaoNadaEIncluido()
+        NovoSiscex()
+        Dim cb = Abre("naoexiste")
+        Assert.Equal(0, cb.DBFSeek("000001/26", "REGISTRO"))
+        Assert.True(cb.DBFEof)
+        cb.DBFIncluir({"", "REGISTRO"}, {"", "000000/26"})
+        Assert.Equal("Não é possível fazer inclusão, não há .dbf selecionado", Mensagens.Last)
+        cb.Finalizar()
+
+        cb = Abre("rigare")
+        IO.File.Delete(IO.Path.Combine("SISCEX", "RIGARE.DBF"))
+        Mensagens.Clear()
+        cb.DBFIncluir({"", "REGISTRO"}, {"", "000000/26"})
+        Assert.Single(Mensagens)
+        cb.Finalizar()
+    End Sub
+
 End Class

@@ -57,7 +57,7 @@ Public Module SiteSP
                 If campos("btnGare") IsNot Nothing Then Return Pagina("gare.aspx", Caixas("txtNome txtVencimento txtReferencia txtValor txtObs") & Botao("btnConfirmar"))
                 If campos("btnDare") IsNot Nothing Then Return Pagina("dare.aspx", Caixas("txtNome txtVencimento txtReferencia txtValor txtObs") & Botao("btnConfirmar"))
                 If campos("btnGnre") IsNot Nothing Then Return Pagina("gnre.aspx", Caixas("txtUf txtNome txtVencimento txtReferencia txtValor txtObs") & Botao("btnConfirmar"))
-                Return Pagina("guia.aspx", Caixas("txtNome txtBase txtObs") & Botao("btnConfirmar"))
+                Return Pagina("guia.aspx", "<span id=""lblErro""></span>" & Caixas("txtNome txtBase txtObs") & Botao("btnConfirmar"))
 
             Case "/simp/alteraadicao.aspx"
                 If campos("btnVoltar") IsNot Nothing Then
