@@ -1,7 +1,3 @@
-Imports System.IO.Directory
-Imports Microsoft.VisualBasic.FileIO.FileSystem
-
-
 Partial Public Class FrmPrincipal
     Inherits System.Windows.Forms.Form
 
