@@ -48,7 +48,7 @@ Friend Class clsCodeBase
 		'     para definir a função prefiro deixar como está '
 		'******************************************************'
 		Dim sentidoT As String 'busca Ascendente ou Descendente
-		Dim varVarreTmp, varCampoTmp As Object
+		Dim varCampoTmp As Object
 		
 		
 		sentidoT = "ASC"
@@ -66,10 +66,9 @@ Friend Class clsCodeBase
 			Call objCb.DBFGotop()
 			Do While Not objCb.DBFEof
 				varCampoTmp = objCb.FieldGet(objCb.DBFAtual, Campo)
-				varVarreTmp = varCampoTmp
 				' Late-bound comparison of the FieldGet text with chave; a numeric key makes VB
 				' compare the text as a number.
-				If varVarreTmp = chave And d4deleted(objCb.DBFAtual) = 0 Then
+				If varCampoTmp = chave And d4deleted(objCb.DBFAtual) = 0 Then
 					LocateFor = True
 					Exit Function
 				End If
@@ -79,8 +78,7 @@ Friend Class clsCodeBase
 			Call objCb.DBFGoBottom()
 			Do While Not objCb.DBFBof
 				varCampoTmp = objCb.FieldGet(objCb.DBFAtual, Campo)
-				varVarreTmp = varCampoTmp
-				If varVarreTmp = chave And d4deleted(objCb.DBFAtual) = 0 Then
+				If varCampoTmp = chave And d4deleted(objCb.DBFAtual) = 0 Then
 					LocateFor = True
 					Exit Function
 				End If
@@ -225,35 +223,33 @@ Friend Class clsCodeBase
         Dim varR As Object
         Dim Tipo As Short
         Dim temp1 As Integer
-        Dim varPtr As Integer
         Dim VaN As Object
 
         varR = ""
-        varPtr = dbf
         ' Types 67, 68 and 76 return the field text from f4str, 77 goes through f4memoStr, and 78
         ' returns f4double, except VALOR_TOT and VR_CIF, which keep their text. Any other type
         ' gives "".
-        Tipo = f4type(d4field(varPtr, Nome))
+        Tipo = f4type(d4field(dbf, Nome))
         If Tipo = 67 Then
-            temp1 = d4field(varPtr, Nome)
+            temp1 = d4field(dbf, Nome)
             varR = f4str(temp1)
             FieldGet = varR
             Exit Function
         End If
         If Tipo = 68 Then
-            temp1 = d4field(varPtr, Nome)
+            temp1 = d4field(dbf, Nome)
             varR = f4str(temp1)
             FieldGet = varR
             Exit Function
         End If
         If Tipo = 76 Then
-            temp1 = d4field(varPtr, Nome)
+            temp1 = d4field(dbf, Nome)
             varR = f4str(temp1)
             FieldGet = varR
             Exit Function
         End If
         If Tipo = 77 Then
-            temp1 = d4field(varPtr, Nome)
+            temp1 = d4field(dbf, Nome)
 
             varR = f4memoStr(temp1)
             FieldGet = varR
@@ -261,12 +257,12 @@ Friend Class clsCodeBase
         End If
         If Tipo = 78 Then
             If UCase(Nome) = "VALOR_TOT" Or UCase(Nome) = "VR_CIF" Then
-                temp1 = d4field(varPtr, Nome)
+                temp1 = d4field(dbf, Nome)
                 varR = f4str(temp1)
                 FieldGet = varR
                 Exit Function
             End If
-            temp1 = d4field(varPtr, Nome)
+            temp1 = d4field(dbf, Nome)
             ' The Double is turned into the String result by VB conversion, so its decimal
             ' separator follows the current culture.
             VaN = f4double(temp1)
@@ -512,7 +508,6 @@ Friend Class clsCodeBase
 		Dim aux2 As Integer
 		Dim bSelectOk As Boolean
 		Dim i, u As Short
-		Dim mvarPtrNtxsTmp As Integer
 		
 		DBFAtual = 0
 		bSelectOk = False
@@ -555,7 +550,6 @@ Friend Class clsCodeBase
 				
 				If bSelectOk Then
 					For u = 1 To NoMaxNtxs
-						mvarPtrNtxsTmp = 0
 						
 						' Each index slot is opened only once; a blank name leaves the slot 0. A
 						' failed i4open also stores 0, so it is retried on the next select and
@@ -564,8 +558,7 @@ Friend Class clsCodeBase
 							'que o bString, que informa se algum ntx precisa ser selecionado
 							If Trim(CStr(DBFNtxs(i, u))) <> "" Then
 								'abertura de ntx --- TAPAR ESTE FURO !!!!
-								mvarPtrNtxsTmp = i4open(aux2, DBFPaths(i) & DBFNtxs(i, u) & ".ntx")
-								mVarPtrNtxs(i, u) = mvarPtrNtxsTmp
+								mVarPtrNtxs(i, u) = i4open(aux2, DBFPaths(i) & DBFNtxs(i, u) & ".ntx")
 								bTemNtx = True
 							End If
 						End If
