@@ -9,7 +9,7 @@ Partial Public Class FrmPrincipal
     End Sub
 
     Private Sub mnuAtualizarGrid_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuAtualizarGrid.Click
-        ' Colunas do grid e os campos do RIGARE de onde vêm; a coluna 0 vem da letra da chave e
+        ' Colunas do grid e os campos do RIGARE de onde vêm; a coluna TIPO vem da letra da chave e
         ' CHAVE, oculta, guarda a chave do registro.
         Dim cColunas() As String = {"TIPO", "REGISTRO", "EMISSAO", "CNPJ/CPF", "NOME", "ENDERECO", "MUNICIPIO", "UF", "BAIRRO", "TELEFONE", "CNAE", "EMAIL", "CEP", "INSC. ESTADUAL", "OBS", "D.I.", "VAL. RECEITA", "ALIQ. ICMS", "VALOR ICMS", "ALIQ. REDUCAO", "BASE CALCULO", "OBS ADICAO", "VENCIMENTO", "REFERENCIA", "BANCO", "AGENCIA", "Tipo Recolhimento", "DATA PAGTO", "Decl Substitutiva", "CHAVE"}
         Dim cCampos() As String = {"TIPOGARE", "REGISTRO", "EMISSAO", "CNPJ", "NOME", "ENDERECO", "MUNICIPIO", "UF", "BAIRRO", "TELEFONE", "CNAE", "EMAIL", "CEP", "INSC_EST", "OBS", "DI", "VALOR_REC", "ALIQ_ICMS", "VALOR_ICMS", "ALIQ_RED", "BASE_CALC", "OBS_ADIC", "VENCTO", "REFERENCIA", "BANCO", "AGENCIA", "TIPO_REC", "DATA_PAGTO", "DECL_SUBST"}
@@ -77,7 +77,7 @@ Partial Public Class FrmPrincipal
         objCb.NtxSelect("rigare")
         objCb.DBFSeek(Grid1("CHAVE", Grid1.CurrentRow.Index).Value, "REGISTRO")
         If Not objCb.DBFEof Then
-            objCb.dbfExcluir(True, "Deseja excluir a guia " & Grid1(0, Grid1.CurrentRow.Index).Value & " do processo " & Grid1(1, Grid1.CurrentRow.Index).Value & "?")
+            objCb.dbfExcluir(True, "Deseja excluir a guia " & Grid1("TIPO", Grid1.CurrentRow.Index).Value & " do processo " & Grid1("REGISTRO", Grid1.CurrentRow.Index).Value & "?")
         End If
         objCb.Commitall()
         objCb.Finalizar()
@@ -431,7 +431,7 @@ Partial Public Class FrmPrincipal
                     End If
 
                     ' The path is lowercased, so every case label here must be lowercase.
-                    Select Case LCase(e.Url.AbsolutePath.ToString)
+                    Select Case LCase(e.Url.AbsolutePath)
                         Case "/siscomeximpweb-7/login_cert.jsp"
                             'VERIFICA SE O USUARIO ESTA LOGADO OU NECESSITA DE SENHA
                             If IsNothing(WBrowser.Document.GetElementById("cpfsenha")) Then
@@ -546,7 +546,7 @@ Partial Public Class FrmPrincipal
                                 KeyOrig = registro.PadRight(12, Space(1))
                                 ' Same key layout as after page1, except that "DECLARAÇÃO." (with
                                 ' the period) maps to X here.
-                                Select Case UCase(Grid1(0, iGrid).Value)
+                                Select Case UCase(Grid1("TIPO", iGrid).Value)
                                     Case "LIBERAÇÃO"
                                         KeyOrig = KeyOrig + "L"
                                     Case "GNRE"
@@ -591,7 +591,7 @@ Partial Public Class FrmPrincipal
                         Case Else
                             ' An unexpected Siscomex page is only reported. The run is not
                             ' cancelled, so the next load is still handled.
-                            MsgBox(e.Url.AbsolutePath.ToString)
+                            MsgBox(e.Url.AbsolutePath)
 
                     End Select
 
@@ -600,7 +600,7 @@ Partial Public Class FrmPrincipal
                     Select Case cSitePadrao
 
                         Case 0 'SAO PAULO
-                            Select Case LCase(e.Url.AbsolutePath.ToString)
+                            Select Case LCase(e.Url.AbsolutePath)
                                 Case "/simp/default.aspx"
 TelaDefault:
                                     DelayCampo(False)
@@ -626,7 +626,7 @@ TelaDefault:
 
                                         EncheTela1_SP()
                                     ElseIf bTem = True Or InStr(1, WBrowser.Document.Body.Parent.InnerHtml, "action=di.aspx", vbTextCompare) > 0 Or InStr(1, WBrowser.Document.Body.Parent.InnerHtml, "action=" & Chr(34) & "di.aspx", vbTextCompare) > 0 Then
-                                        Select Case UCase(Grid1(0, iGrid).Value)
+                                        Select Case UCase(Grid1("TIPO", iGrid).Value)
 
                                             Case "LIBERAÇÃO"
                                                 'tela de dar liberação
@@ -685,7 +685,7 @@ TelaDefault:
                                         ' and alteraadicao.aspx to the edit branch.
                                         If InStr(1, WBrowser.Document.Body.InnerHtml, "dtgAdicao", vbTextCompare) <> 0 Then
 
-                                            Select Case UCase(Grid1(0, iGrid).Value)
+                                            Select Case UCase(Grid1("TIPO", iGrid).Value)
 
                                                 Case "LIBERAÇÃO"
                                                     If LerINI("CONFIGURACAO", "TESTE", "", "") <> "" Then
@@ -729,7 +729,7 @@ TelaDefault:
                                             End Select
                                         Else
 
-                                            Select Case UCase(Grid1(0, iGrid).Value)
+                                            Select Case UCase(Grid1("TIPO", iGrid).Value)
 
                                                 Case "LIBERAÇÃO"
                                                     WBrowser.Document.GetElementById("btnGuia").InvokeMember("click")
@@ -783,7 +783,7 @@ TelaDefault:
                                         If InStr(1, WBrowser.Document.Body.InnerHtml, "btnAlterar", vbTextCompare) <> 0 Then
                                             ' Additions of a RECOLHIMENTO process are saved
                                             ' unchanged.
-                                            If UCase(Grid1(0, iGrid).Value) = "RECOLHIMENTO" Then
+                                            If UCase(Grid1("TIPO", iGrid).Value) = "RECOLHIMENTO" Then
                                                 bPostBack = False
                                                 DelayCampo(False)
                                                 WBrowser.Document.GetElementById("btnAlterar").InvokeMember("click")
@@ -812,7 +812,7 @@ TelaDefault:
                                                 Exit Sub
                                             End If
 
-                                            If UCase(Grid1(0, iGrid).Value) = "LIBERAÇÃO" And objCb.FieldGet(objCb.DBFAtual, "TIPOGARE").Trim <> "L" Then
+                                            If UCase(Grid1("TIPO", iGrid).Value) = "LIBERAÇÃO" And objCb.FieldGet(objCb.DBFAtual, "TIPOGARE").Trim <> "L" Then
                                                 bPostBack = False
                                                 DelayCampo(False)
                                                 WBrowser.Document.GetElementById("btnAlterar").InvokeMember("click")
@@ -945,7 +945,7 @@ SemAlteracao:
                                             objCb.NtxSelect("rigare")
 
 
-                                            Select Case UCase(Grid1(0, iGrid).Value)
+                                            Select Case UCase(Grid1("TIPO", iGrid).Value)
 
                                                 Case "LIBERAÇÃO"
                                                     If InStr(1, WBrowser.Document.Body.InnerHtml, "btnGuia", vbTextCompare) = 0 Then
@@ -972,7 +972,7 @@ SemAlteracao:
                                             GoTo fim
                                         End If
 
-                                        Select Case UCase(Grid1(0, iGrid).Value)
+                                        Select Case UCase(Grid1("TIPO", iGrid).Value)
 
                                             Case "LIBERAÇÃO"
                                                 'tela de dar liberação
@@ -1087,7 +1087,7 @@ SemAlteracao:
                                         ' A record is used only when TIPOGARE equals the first
                                         ' letter of the grid type, e.g. "LIBERAÇÃO" matches "L".
                                         ' An empty grid type makes Substring throw.
-                                        If Grid1(0, iGrid).Value.ToString.Substring(0, 1).ToUpper = objCb.FieldGet(objCb.DBFAtual, "TIPOGARE").Trim.ToUpper Then
+                                        If Grid1("TIPO", iGrid).Value.ToString.Substring(0, 1).ToUpper = objCb.FieldGet(objCb.DBFAtual, "TIPOGARE").Trim.ToUpper Then
 
                                             ' The index is ordered by REGISTRO, so the first
                                             ' record of another process means this one has no more
@@ -1167,14 +1167,14 @@ SemAlteracao:
 
                                         End If
                                     End If
-                                Case UCase("HTTP://WWW1.FAZENDA.RJ.GOV.BR/PROJETOGCTBRADESCO/BR/GOV/RJ/SEF/GCT/WEB/EMITIRDOCUMENTOARRECADACAO/INCLUIRDEBITO.DO")
+                                Case "HTTP://WWW1.FAZENDA.RJ.GOV.BR/PROJETOGCTBRADESCO/BR/GOV/RJ/SEF/GCT/WEB/EMITIRDOCUMENTOARRECADACAO/INCLUIRDEBITO.DO"
                                     'codigo que preenche campos...
                                     DelayCampo(True)
                                     ' The field is found by position among the inputs, so any
                                     ' change in the number of inputs on the page shifts it.
                                     WBrowser.Document.GetElementsByTagName("input").Item(13).Focus()
                                     WBrowser.Document.GetElementsByTagName("input").Item(13).InvokeMember("click")
-                                Case UCase("HTTP://WWW1.FAZENDA.RJ.GOV.BR/PROJETOGCTBRADESCO/BR/GOV/RJ/SEF/GCT/WEB/EMITIRDOCUMENTOARRECADACAO/BEGIN.DO")
+                                Case "HTTP://WWW1.FAZENDA.RJ.GOV.BR/PROJETOGCTBRADESCO/BR/GOV/RJ/SEF/GCT/WEB/EMITIRDOCUMENTOARRECADACAO/BEGIN.DO"
 
                                     GoTo page1
                                 Case Else
@@ -1254,14 +1254,14 @@ SemAlteracao:
                                         Dim municipio As String
                                         If InStr(WBrowser.Document.Body.InnerHtml, "txt_cdseqmunic") > 0 Then
 
-                                            municipio = Grid1(6, iGrid).Value.ToString
+                                            municipio = Grid1("MUNICIPIO", iGrid).Value.ToString
                                             DelayCampo(False)
                                             WBrowser.Document.GetElementById("txt_cdseqmunic").Focus()
                                             DelayCampo(False)
 
                                             Dim inti As Integer
-                                            ' The municipality from grid column 6 is typed one
-                                            ' character at a time into the focused field.
+                                            ' The grid's MUNICIPIO is typed one character at a
+                                            ' time into the focused field.
                                             For inti = 1 To Len(municipio)
                                                 SendKeys.SendWait(Mid(municipio, inti, 1))
 
@@ -1277,9 +1277,8 @@ SemAlteracao:
 
                                 Case "http://e-dua.sefaz.es.gov.br/aplicacoes/verifica_dados.asp"
                                     Dim obs As String
-                                    obs = Grid1(14, iGrid).Value.ToString
-                                    ' At most 255 characters of the note from grid column 14 are
-                                    ' sent.
+                                    obs = Grid1("OBS", iGrid).Value.ToString
+                                    ' At most 255 characters of the grid's OBS are sent.
                                     If obs.Length > 255 Then obs = obs.Substring(0, 255)
                                     DelayCampo(False)
                                     WBrowser.Document.GetElementById("TXT_INFO_COMPLEMENTARES").SetAttribute("value", obs)
@@ -1399,7 +1398,7 @@ page1:  'completou as informacoes
 
             strLink = LerINI("CONFIGURACAO", "WEBSERVICE", "", "")
             strLink = Replace(strLink, "<PROCESSO>", registro)
-            strLink = Replace(strLink, "<VALOR_ICMS>", Grid1(18, iGrid).Value)
+            strLink = Replace(strLink, "<VALOR_ICMS>", Grid1("VALOR ICMS", iGrid).Value)
             intWindowID = Me.Handle.ToInt32
             OpenDoc(intWindowID, strLink)
 
@@ -1410,7 +1409,7 @@ page1:  'completou as informacoes
         objCb.NtxSelect("rigare")
 
         KeyOrig = registro.PadRight(12, Space(1))
-        Select Case UCase(Grid1(0, iGrid).Value)
+        Select Case UCase(Grid1("TIPO", iGrid).Value)
             Case "LIBERAÇÃO"
                 KeyOrig = KeyOrig + "L"
             Case "GNRE"
@@ -1434,10 +1433,10 @@ page1:  'completou as informacoes
         End If
 
         objCb.DBFSeek(KeyOrig, "REGISTRO")
-        ' The emission date goes to grid column 2 and to EMISSAO, and the printed counter grows
-        ' only when the rigare record is found.
+        ' The emission date goes to the grid's and the record's EMISSAO, and the printed counter
+        ' grows only when the rigare record is found.
         If objCb.FieldGet(objCb.DBFAtual, "Registro").Trim = registro Then
-            Grid1(2, iGrid).Value = Format(Now(), "dd/MM/yyyy")
+            Grid1("EMISSAO", iGrid).Value = Format(Now(), "dd/MM/yyyy")
             objCb.DBFAtualizar("EMISSAO", Format(Now(), "dd/MM/yyyy"))
             GaresImpressos = GaresImpressos + 1
             lblGares.Text = "Gares Impressos " & GaresImpressos & "/" & TotalGares

@@ -18,7 +18,7 @@ Public Class EmissaoEstadosTests
         Emite(frm, 0)
         Assert.Contains("HtmlElement.Focus", Mensagens.Single())
         Assert.Equal(PagInicial, frm.lblStatus.Text)
-        Assert.Equal("", frm.Grid1(2, 0).Value)
+        Assert.Equal("", frm.Grid1("EMISSAO", 0).Value)
         frm.Close()
     End Sub
 
@@ -28,7 +28,7 @@ Public Class EmissaoEstadosTests
         Emite(frm, 0)
         Espera(Function() frm.WBrowser.Url.ToString = PagInicial)
         Assert.Empty(Mensagens)
-        Assert.Equal(Hoje, frm.Grid1(2, 0).Value)
+        Assert.Equal(Hoje, frm.Grid1("EMISSAO", 0).Value)
         Assert.Equal("GR-PR receita=1015 cnpj=12345678000195 referencia=12/2026 vencimento=20/12/2026 valor=1830.5", Saida.ToString.Trim)
         frm.Close()
     End Sub
@@ -38,7 +38,7 @@ Public Class EmissaoEstadosTests
         Dim frm = Abre(3)
         Emite(frm, 0)
         Assert.Empty(Mensagens)
-        Assert.Equal(Hoje, frm.Grid1(2, 0).Value)
+        Assert.Equal(Hoje, frm.Grid1("EMISSAO", 0).Value)
         Assert.Equal("DAE-MG codigoReceita=0316 numeroIdentificacao=12345678000195 periodoReferencia=12/2026 dataVencimento=20/12/2026 valorPrincipal=1830.5", Saida.ToString.Trim)
         frm.Close()
     End Sub
@@ -48,7 +48,7 @@ Public Class EmissaoEstadosTests
         Dim frm = Abre(3)
         Emite(frm, 4)
         Assert.Equal("O campo CNPJ/CPF é obrigatório.", Mensagens.Single())
-        Assert.Equal("", frm.Grid1(2, 4).Value)
+        Assert.Equal("", frm.Grid1("EMISSAO", 4).Value)
         Assert.Equal("", Saida.ToString)
         frm.Close()
     End Sub
@@ -61,7 +61,7 @@ Public Class EmissaoEstadosTests
         ' A etapa do município veio do envio da tela inicial preenchida.
         Assert.NotNull(frm.WBrowser.Document.GetElementById("txt_cdseqmunic"))
         Assert.Equal("12345678000195", frm.WBrowser.Document.GetElementById("txt_nrcpfcnpj").GetAttribute("value"))
-        Assert.Equal("", frm.Grid1(2, 0).Value)
+        Assert.Equal("", frm.Grid1("EMISSAO", 0).Value)
         frm.Close()
     End Sub
 
@@ -91,7 +91,7 @@ Public Class EmissaoEstadosTests
         Emite(frm, 0)
         Espera(Function() Saida.ToString <> "")
         Assert.Empty(Mensagens)
-        Assert.Equal(Hoje, frm.Grid1(2, 0).Value)
+        Assert.Equal(Hoje, frm.Grid1("EMISSAO", 0).Value)
         Assert.StartsWith("DAR-SC receita=1716 tipoId=2 txtIdentificacao=12345678000195 txtReferencia=12/2026 txtVencimento=20/12/2026 txtValor=1830.5 txtInfo=", Saida.ToString)
         frm.Close()
     End Sub
@@ -101,7 +101,7 @@ Public Class EmissaoEstadosTests
         Dim frm = Abre(6)
         Emite(frm, 4)
         Assert.Contains("não tem CNPJ", Mensagens.Single())
-        Assert.Equal("", frm.Grid1(2, 4).Value)
+        Assert.Equal("", frm.Grid1("EMISSAO", 4).Value)
         Assert.Equal("", Saida.ToString)
         frm.Close()
     End Sub

@@ -18,7 +18,7 @@ Public Class EmissaoSPTests
 
     Private Shared Sub AssertaGravada(ByVal frm As FrmPrincipal, ByVal nLinha As Integer)
         Assert.Empty(Mensagens)
-        Assert.Equal(Format(Now, "dd/MM/yyyy"), frm.Grid1(2, nLinha).Value)
+        Assert.Equal(Format(Now, "dd/MM/yyyy"), frm.Grid1("EMISSAO", nLinha).Value)
         Assert.Equal("Gares Impressos 1/5", frm.lblGares.Text)
         Assert.Equal("TRANSFERÊNCIA CONCLUÍDA", frm.lblload.Text)
     End Sub
@@ -61,7 +61,7 @@ Public Class EmissaoSPTests
         Dim frm = AbreSP()
         Emite(frm, 4)
         Assert.Equal("Campo obrigatório não preenchido: Cnpj.", Mensagens.Single())
-        Assert.Equal("", frm.Grid1(2, 4).Value)
+        Assert.Equal("", frm.Grid1("EMISSAO", 4).Value)
         Assert.Equal("Gares Impressos 0/5", frm.lblGares.Text)
         Assert.Equal("", Saida.ToString)
         frm.Close()
@@ -81,7 +81,7 @@ Public Class EmissaoSPTests
         Assert.False(frm.cmdCancelar.Enabled)
         Assert.Equal("/simp/di.aspx", frm.WBrowser.Url.AbsolutePath)
         frm.mnuAtualizarGrid.PerformClick()
-        Assert.Equal("", frm.Grid1(2, 0).Value)
+        Assert.Equal("", frm.Grid1("EMISSAO", 0).Value)
         Assert.Equal("", Saida.ToString)
         Assert.Empty(Mensagens)
         frm.Close()
