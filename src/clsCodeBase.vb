@@ -399,7 +399,7 @@ Friend Class clsCodeBase
 				
 			End If
 		Else
-			DBFSeek = -CShort(False)
+			DBFSeek = 0
 			DBFEof = True
 		End If
 	End Function
